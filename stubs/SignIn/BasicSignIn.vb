@@ -1,0 +1,29 @@
+' Stand-in for Windows sign-in (integrated authentication), which this host lacks. Registered as
+' an HttpModule in web.config, it sets the request's user to the user name of the request's HTTP
+' Basic credentials, as the winlogin of tbl_employers; the password is not checked. A request
+' without credentials is anonymous (an empty user name).
+Imports System.Security.Principal
+Imports System.Text
+Imports System.Web
+
+Public Class BasicSignInModule
+    Implements IHttpModule
+
+    Public Sub Init(ByVal application As HttpApplication) Implements IHttpModule.Init
+        AddHandler application.AuthenticateRequest, AddressOf SignIn
+    End Sub
+
+    Private Sub SignIn(ByVal sender As Object, ByVal e As System.EventArgs)
+        Dim context As HttpContext = DirectCast(sender, HttpApplication).Context
+        Dim name As String = ""
+        Dim header As String = context.Request.Headers("Authorization")
+        If header IsNot Nothing AndAlso header.StartsWith("Basic ", System.StringComparison.OrdinalIgnoreCase) Then
+            Dim pair As String = Encoding.UTF8.GetString(System.Convert.FromBase64String(header.Substring(6).Trim()))
+            name = pair.Split(":"c)(0)
+        End If
+        context.User = New GenericPrincipal(New GenericIdentity(name, If(name = "", "", "Basic")), New String() {})
+    End Sub
+
+    Public Sub Dispose() Implements IHttpModule.Dispose
+    End Sub
+End Class

@@ -72,7 +72,9 @@ Public Class GarsaLorAdmClass
         elseif (act = "savenewnewsgroup") Or (act = "saveeditednewsgroup") Then
             SubmitEditNewsGroupBtn(act,id)
         elseif (act = "deletenews") Then
+            DeleteBtn("tbl_news", id, "listnews")
         elseif (act = "deletenewsgroup") Then
+            DeleteBtn("tbl_news_groups", id, "listnewsgroups")
         end if
     End Sub
     Sub DisplayFormEditNews(ByVal TypeForm as String, ByVal ID as Integer,ByVal GroupID as Integer)
@@ -1050,4 +1052,13 @@ Public Class GarsaLorAdmClass
         Response.Redirect(ScriptSelfName & "?act=listnewsgroups")        
         
      End Sub
+    Sub DeleteBtn(ByVal TableName as String, ByVal ID as Integer, ByVal ListAct as String)
+        cn1 = New OleDbConnection(myConn1)
+        cn1.Open()
+        cmd1 = New OleDbCommand("UPDATE " & TableName & " SET isdeleted=TRUE WHERE id=?", cn1)
+        cmd1.Parameters.AddWithValue("@id", ID)
+        cmd1.ExecuteNonQuery()
+        cn1.Close()
+        Response.Redirect(ScriptSelfName & "?act=" & ListAct)
+    End Sub
 End Class

@@ -69,23 +69,6 @@ Public Class Site
         Return PostBody(pathAndQuery, "application/x-www-form-urlencoded", Encoding.UTF8.GetBytes(body.ToString()), user)
     End Function
 
-    ' Posts the fields as multipart/form-data with one file field of a JPEG.
-    Public Function PostFile(ByVal pathAndQuery As String, ByVal fields() As String, ByVal fileField As String, ByVal jpeg() As Byte, Optional ByVal user As String = "") As String
-        Dim boundary As String = "----b" & Guid.NewGuid().ToString("N")
-        Dim data As New MemoryStream
-        Dim write = Sub(s As String)
-                        Dim b() As Byte = Encoding.UTF8.GetBytes(s)
-                        data.Write(b, 0, b.Length)
-                    End Sub
-        For i As Integer = 0 To fields.Length - 1 Step 2
-            write("--" & boundary & vbCrLf & "Content-Disposition: form-data; name=""" & fields(i) & """" & vbCrLf & vbCrLf & fields(i + 1) & vbCrLf)
-        Next
-        write("--" & boundary & vbCrLf & "Content-Disposition: form-data; name=""" & fileField & """; filename=""photo.jpg""" & vbCrLf & "Content-Type: image/jpeg" & vbCrLf & vbCrLf)
-        data.Write(jpeg, 0, jpeg.Length)
-        write(vbCrLf & "--" & boundary & "--" & vbCrLf)
-        Return PostBody(pathAndQuery, "multipart/form-data; boundary=" & boundary, data.ToArray(), user)
-    End Function
-
     Private Function PostBody(ByVal pathAndQuery As String, ByVal contentType As String, ByVal data() As Byte, ByVal user As String) As String
         Dim request As HttpWebRequest = DirectCast(WebRequest.Create("http://127.0.0.1:" & Port & "/" & pathAndQuery), HttpWebRequest)
         request.Method = "POST"
@@ -111,18 +94,6 @@ Public Class Site
             p.WaitForExit()
             Return output.Trim()
         End Using
-    End Function
-
-    ' The delivered messages of the SMTP sink, each as its raw text.
-    Public Function Mails() As List(Of String)
-        Dim result As New List(Of String)
-        Dim folder As String = Path.Combine(Run, "mail", "new")
-        If Directory.Exists(folder) Then
-            For Each f As String In Directory.GetFiles(folder)
-                result.Add(File.ReadAllText(f))
-            Next
-        End If
-        Return result
     End Function
 End Class
 

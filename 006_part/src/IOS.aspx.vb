@@ -1,6 +1,6 @@
 ' Produces the organizer's main page by writing raw HTML and script through Response.Write instead
 ' of server controls. Page_Load first reads the connection string, then GetMainMenuItems walks
-' tbl_main_menu from the root ParentID held in NumMenu. For every item whose GetParent check finds
+' tbl_main_menu from the top-level rows, ParentID 0. For every item whose GetParent check finds
 ' visible children it recurses through GetMenuItems, and all the generated markup gathers in the
 ' shared field lb_MenuText. PrintMainMenuPage then writes the head, the client scripts, the header
 ' image chosen in tbl_configs, the collected menu markup, the constructor call that builds the
@@ -37,8 +37,7 @@ Public Class IOSClass
     ''' </summary>
     Dim lb_MenuText As String
     ''' <summary>
-    ''' Plays two roles: it is the ParentID that marks top-level rows in tbl_main_menu, and it is
-    ''' the number appended to Radmenu to name both the root span and the single client object,
+    ''' The number appended to Radmenu to name both the root span and the single client object,
     ''' Radmenu172, that every generated handler calls.
     ''' </summary>
     Dim NumMenu As Integer = 172
@@ -51,10 +50,10 @@ Public Class IOSClass
         'инициализация переменных и подключения к БД
         myConn1 = ConfigurationSettings.AppSettings("ConnectionString")
 
-        ' NumMenu is passed both as the parent to list and as the id suffix; at the top level
-        ' these coincide, so the root span becomes Radmenu172 and its items Radmenu172_i0,
+        ' Top-level rows have ParentID 0, as adm_ixdezo_menu.aspx saves them; NumMenu is the id
+        ' suffix, so the root span becomes Radmenu172 and its items Radmenu172_i0,
         ' Radmenu172_i1 and so on. The Integer suffix is converted to a String by the call.
-        GetMainMenuItems(NumMenu, NumMenu)
+        GetMainMenuItems(0, NumMenu)
 
         ' Must come after the build, because it writes lb_MenuText exactly as it stands at this
         ' point.
@@ -284,13 +283,13 @@ Public Class IOSClass
         text &= "		</td>" & vbCrLf
 
 
-        ' The root span's id is Radmenu plus ParentID, i.e. Radmenu172, the root group id passed
+        ' The root span's id is Radmenu plus Suffix, i.e. Radmenu172, the root group id passed
         ' to the client constructor. Its rmExpDir is not read, because PopulateGroup reads
         ' rmExpDir only from child group containers. The first table inside the span is
         ' MainMenuTable, which PopulateGroup skips by starting at index 1, so this wrapper must
         ' stay the first table in the span.
-        lb_MenuText &= vbCrLf & "<SPAN id=""Radmenu" & ParentID & """ rmExpDir=""right"" onmouseout=""" & _
-        "Radmenu" & ParentID & ".HideGroup(this,'Radmenu" & ParentID & "');"">" & vbCrLf & _
+        lb_MenuText &= vbCrLf & "<SPAN id=""Radmenu" & Suffix & """ rmExpDir=""right"" onmouseout=""" & _
+        "Radmenu" & Suffix & ".HideGroup(this,'Radmenu" & Suffix & "');"">" & vbCrLf & _
         "	<table " & _
         "name=""MainMenuTable"" id=""MainMenuTable"" align=""center"" class=""MenuGroupTop"" cellpadding=""0"" cellspacing=""0"" style="
         ' The bar starts at a fixed 700px width; the body onload handler replaces it with a width

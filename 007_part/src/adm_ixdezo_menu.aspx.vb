@@ -742,7 +742,7 @@ Public Class IXDEZOMenuAdmClass
         cn1 = New OleDbConnection(myConn1)
         cn1.Open()
 
-        myQuery1 = "UPDATE tbl_main_menu SET isdeleted=TRUE WHERE id=" & ID
+        myQuery1 = "UPDATE tbl_main_menu SET isdeleted=TRUE, isvisible=FALSE WHERE id=" & ID
         cmd1 = New OleDbCommand(myQuery1, cn1)
         cmd1.ExecuteNonQuery()
 

@@ -8,7 +8,7 @@ Imports System.Text
 Public Class Site
     Implements IDisposable
 
-    Public ReadOnly Root As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", ".."))
+    Public ReadOnly Root As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Site).Assembly.Location), "..", ".."))
     Public ReadOnly Run As String = Path.Combine(Path.GetTempPath(), "intranet-tests-" & Process.GetCurrentProcess().Id)
     Public ReadOnly Port As Integer = 18080
     Public ReadOnly SmtpPort As Integer = 18025

@@ -35,10 +35,16 @@ Public Class Site
         Shell("stop", "")
     End Sub
 
-    Private Function Send(ByVal request As HttpWebRequest, ByVal user As String) As String
+    ' A request to the site, signed in as the user when one is given (HTTP Basic, as the sign-in stand-in reads it).
+    Private Function Open(ByVal pathAndQuery As String, ByVal user As String) As HttpWebRequest
+        Dim request As HttpWebRequest = DirectCast(WebRequest.Create("http://127.0.0.1:" & Port & "/" & pathAndQuery), HttpWebRequest)
+        If user <> "" Then request.Headers("Authorization") = "Basic " & Convert.ToBase64String(Encoding.UTF8.GetBytes(user & ":x"))
+        Return request
+    End Function
+
+    Private Function Send(ByVal request As HttpWebRequest) As String
         request.AllowAutoRedirect = False
         request.Timeout = 60000
-        If user <> "" Then request.Headers("Authorization") = "Basic " & Convert.ToBase64String(Encoding.UTF8.GetBytes(user & ":x"))
         Dim response As HttpWebResponse
         Try
             response = DirectCast(request.GetResponse(), HttpWebResponse)
@@ -56,7 +62,7 @@ Public Class Site
     End Function
 
     Public Function [Get](ByVal pathAndQuery As String, Optional ByVal user As String = "") As String
-        Return Send(DirectCast(WebRequest.Create("http://127.0.0.1:" & Port & "/" & pathAndQuery), HttpWebRequest), user)
+        Return Send(Open(pathAndQuery, user))
     End Function
 
     ' Posts the fields as a form; pairs are name, value, name, value...
@@ -69,15 +75,49 @@ Public Class Site
         Return PostBody(pathAndQuery, "application/x-www-form-urlencoded", Encoding.UTF8.GetBytes(body.ToString()), user)
     End Function
 
+    ' Posts the fields and one file as multipart/form-data, as a browser posts a form with a file input.
+    Public Function PostFile(ByVal pathAndQuery As String, ByVal fields() As String, ByVal fileField As String, ByVal fileName As String,
+                             ByVal file() As Byte, Optional ByVal user As String = "") As String
+        Dim boundary As String = "----intranet-test"
+        Dim text As New StringBuilder
+        For i As Integer = 0 To fields.Length - 1 Step 2
+            text.Append("--" & boundary & vbCrLf & "Content-Disposition: form-data; name=""" & fields(i) & """" & vbCrLf & vbCrLf & fields(i + 1) & vbCrLf)
+        Next
+        text.Append("--" & boundary & vbCrLf & "Content-Disposition: form-data; name=""" & fileField & """; filename=""" & fileName & """" & vbCrLf &
+                    "Content-Type: image/jpeg" & vbCrLf & vbCrLf)
+        Dim body As New MemoryStream
+        Dim head() As Byte = Encoding.UTF8.GetBytes(text.ToString())
+        Dim tail() As Byte = Encoding.UTF8.GetBytes(vbCrLf & "--" & boundary & "--" & vbCrLf)
+        body.Write(head, 0, head.Length)
+        body.Write(file, 0, file.Length)
+        body.Write(tail, 0, tail.Length)
+        Return PostBody(pathAndQuery, "multipart/form-data; boundary=" & boundary, body.ToArray(), user)
+    End Function
+
+    ' A JPEG of the given size, to upload as a photo.
+    Public Shared Function Jpeg(ByVal width As Integer, ByVal height As Integer) As Byte()
+        Using picture As New Drawing.Bitmap(width, height), stream As New MemoryStream
+            picture.Save(stream, Drawing.Imaging.ImageFormat.Jpeg)
+            Return stream.ToArray()
+        End Using
+    End Function
+
+    ' Gets a picture that a page serves.
+    Public Function GetImage(ByVal pathAndQuery As String) As Drawing.Image
+        Using client As New WebClient
+            Return Drawing.Image.FromStream(New MemoryStream(client.DownloadData("http://127.0.0.1:" & Port & "/" & pathAndQuery)))
+        End Using
+    End Function
+
     Private Function PostBody(ByVal pathAndQuery As String, ByVal contentType As String, ByVal data() As Byte, ByVal user As String) As String
-        Dim request As HttpWebRequest = DirectCast(WebRequest.Create("http://127.0.0.1:" & Port & "/" & pathAndQuery), HttpWebRequest)
+        Dim request As HttpWebRequest = Open(pathAndQuery, user)
         request.Method = "POST"
         request.ContentType = contentType
         request.ContentLength = data.Length
         Using s As Stream = request.GetRequestStream()
             s.Write(data, 0, data.Length)
         End Using
-        Return Send(request, user)
+        Return Send(request)
     End Function
 
     ' Runs SQL on the test database with sqlite3 and returns its rows, one line each, columns joined by |.

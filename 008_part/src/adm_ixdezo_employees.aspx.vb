@@ -641,9 +641,9 @@ Public Class IXDEZOEmployeesAdmClass
             ' beyond rounding nothing is cropped or distorted.
             Gr.DrawImage(OrigImage, 0, 0, NewWidth, NewHeight)
             If TypeSave = "savenewuser" Then
-                ' For a new employee the photo number is the highest id currently in tbl_files.
-                ' That number names the file on disk and is stored as the employee's photoid in
-                ' the INSERT below.
+                ' For a new employee the photo number is one above the highest id in tbl_files,
+                ' the id that the INSERT below gives its row. That number names the file on disk
+                ' and is stored as the employee's photoid.
                 myQuery1 = "SELECT MAX(id) FROM tbl_files"
                 cmd1 = New OleDbCommand(myQuery1, cn1)
                 reader1 = cmd1.ExecuteReader()
@@ -656,6 +656,7 @@ Public Class IXDEZOEmployeesAdmClass
                     End If
                 End If
                 reader1.Close()
+                IDFile = IDFile + 1
                 ' The path is the FilesPath setting with the number appended directly, so
                 ' FilesPath must end with a directory separator. Example: an IDFile of 12 gives
                 ' the FilesPath folder plus a file named 12, with no extension. FileMode.Create

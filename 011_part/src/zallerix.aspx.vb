@@ -229,7 +229,7 @@ Public Class ZalleRixClass
         Response.Write("</DIV>" & vbCrLf & vbCrLf)
 
         Response.Write("<script language=javascript>" & vbCrLf)
-        Response.Write("RadTree1 = new RadTreeView('_ctl1:_ctl0:RadTree1','RadTree1Div','RadTree1_0','TreeNode','TreeNodeOver','TreeNodeSelect',false,true,'RadTree1',false,0,'TreeNodeDisabled','TreeNodeEdit');")
+        Response.Write("RadTree1 = new RadTreeView('_ctl1:_ctl0:RadTree1','RadTree1Div','RadTree1_0','TreeNode','TreeNodeOver','TreeNodeSelect',false,(document.all) ? true : false,'RadTree1',false,0,'TreeNodeDisabled','TreeNodeEdit');")
         Response.Write("RadTree1.ExpandDelay = 0;" & vbCrLf)
         Response.Write("RadTree1.TabIndex = 1;" & vbCrLf)
         Response.Write("RadTree1.LoadingMessage = '(Loading ..)';" & vbCrLf)
@@ -410,10 +410,10 @@ Public Class ZalleRixClass
                 reader1 = cmd1.ExecuteReader()
                 If reader1.HasRows = True Then
                     reader1.Read()
-                    If reader1.IsDBNull(0) = False Then filecnt = reader1.GetInt32(0) + 1
+                    If reader1.IsDBNull(0) = False Then filecnt = reader1.GetInt32(0)
                 End If
                 reader1.Close()
-                fs = New System.IO.FileStream(Request.PhysicalApplicationPath & "files\" & filecnt, System.IO.FileMode.Create, System.IO.FileAccess.Write)
+                fs = New System.IO.FileStream(System.Configuration.ConfigurationSettings.AppSettings.Item("FilesPath") & filecnt, System.IO.FileMode.Create, System.IO.FileAccess.Write)
                 resizedImage.Save(fs, System.Drawing.Imaging.ImageFormat.Jpeg)
 
                 myQuery1 = "UPDATE tbl_employers SET photoid=" & filecnt & " WHERE UCASE(winlogin)=?"
@@ -425,11 +425,11 @@ Public Class ZalleRixClass
 
             ElseIf filecnt > 0 Then
                 Try
-                    System.IO.File.Delete(Request.PhysicalApplicationPath & "files\" & filecnt)
+                    System.IO.File.Delete(System.Configuration.ConfigurationSettings.AppSettings.Item("FilesPath") & filecnt)
                 Catch ex As Exception
 
                 End Try
-                fs = New System.IO.FileStream(Request.PhysicalApplicationPath & "files\" & filecnt, System.IO.FileMode.Create, System.IO.FileAccess.Write)
+                fs = New System.IO.FileStream(System.Configuration.ConfigurationSettings.AppSettings.Item("FilesPath") & filecnt, System.IO.FileMode.Create, System.IO.FileAccess.Write)
                 resizedImage.Save(fs, System.Drawing.Imaging.ImageFormat.Jpeg)
                 myQuery1 = "UPDATE tbl_files SET NameOfFile=?, SizeOfFile=" & fs.Length & " WHERE id=" & filecnt
                 cmd1 = New OleDbCommand(myQuery1, cn1)

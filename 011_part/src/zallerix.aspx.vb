@@ -52,14 +52,17 @@ Public Class ZalleRixClass
             myQuery1 = "SELECT chairmanid FROM tbl_configs"
             cmd1 = New OleDbCommand(myQuery1, cn1)
             reader1 = cmd1.ExecuteReader()
+            ' LoadFromEmployees opens its own connection in cn1 and reader1, so this pair is kept to be closed here.
+            Dim ConfigsReader As OleDbDataReader = reader1
+            Dim ConfigsConn As OleDbConnection = cn1
             If reader1.HasRows = True Then
                 reader1.Read()
                 If reader1.IsDBNull(0) = False Then
                     LoadFromEmployees("RadTree1", "RadTree1", rtnLevel, reader1.GetInt32(0), rtnParentPosition, rtnText, rtnValue)
                 End If
             End If
-            reader1.Close()
-            cn1.Close()
+            ConfigsReader.Close()
+            ConfigsConn.Close()
 
             PrintHeaderPage()
             PrintLeftFramePage()

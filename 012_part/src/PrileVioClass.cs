@@ -1393,7 +1393,8 @@ public class PrileVioClass : System.Web.UI.Page
         }
         else if (TypeSave == "savenewticket")
         {
-            // Получаем ID нового тикета
+            // Получаем ID нового тикета (1 для первого: id 0 открывает форму нового тикета)
+            ID = 1;
             myQuery1 = "SELECT MAX(id) FROM tbl_tickets";
             cmd1 = new OleDbCommand(myQuery1, cn1);
             reader1 = cmd1.ExecuteReader();

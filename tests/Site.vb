@@ -11,7 +11,6 @@ Public Class Site
     Public ReadOnly Root As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Site).Assembly.Location), "..", ".."))
     Public ReadOnly Run As String = Path.Combine(Path.GetTempPath(), "intranet-tests-" & Process.GetCurrentProcess().Id)
     Public ReadOnly Port As Integer = 18080
-    Public ReadOnly SmtpPort As Integer = 18025
 
     Public Sub New()
         If Directory.Exists(Run) Then Directory.Delete(Run, True)
@@ -24,7 +23,6 @@ Public Class Site
         info.UseShellExecute = False
         info.EnvironmentVariables("RUN") = Run
         info.EnvironmentVariables("PORT") = CStr(Port)
-        info.EnvironmentVariables("SMTP_PORT") = CStr(SmtpPort)
         info.EnvironmentVariables("NOBUILD") = "1"
         Using p As Process = Process.Start(info)
             p.WaitForExit(120000)

@@ -911,7 +911,7 @@ Public Class IXDEZOMailGroupsAdmClass
             End If
             reader1.Close()
 
-            postedFile.SaveAs(Request.PhysicalApplicationPath & "files\" & last_file_id)
+            postedFile.SaveAs(ConfigurationSettings.AppSettings("FilesPath") & last_file_id)
 
             myQuery1 = "DELETE FROM tbl_files_spam WHERE spam_id=" & spam_id & " AND file_id=" & last_file_id
             cmd1 = New OleDbCommand(myQuery1, cn1)
@@ -998,6 +998,24 @@ Public Class IXDEZOMailGroupsAdmClass
                                                 SmtpMail.Send(myMessage)
                                             End If
                                         End If
+                                        reader3.Close()
+                                    ElseIf (reader2.GetBoolean(1) = True) Then
+                                        ' The employees of a sub-group of the chosen group get the message too.
+                                        myQuery3 = "SELECT email FROM tbl_employers WHERE email IS NOT NULL AND id IN (SELECT empl_id FROM tbl_mg_empl WHERE issubmailgroup=FALSE AND mailgroup_id=?)"
+                                        cmd3 = New OleDbCommand(myQuery3, cn3)
+                                        cmd3.Parameters.AddWithValue("?", reader2.GetInt32(0))
+                                        reader3 = cmd3.ExecuteReader()
+                                        While reader3.Read()
+                                            Dim myMessage As MailMessage = New MailMessage
+                                            myMessage.To() = reader3.GetString(0)
+                                            myMessage.From() = UserEMail
+                                            myMessage.Subject() = mySpamSubject
+                                            myMessage.Priority = MailPriority.High
+                                            myMessage.Body() = mySpamBody & vbCrLf & vbCrLf
+                                            myMessage.BodyFormat = MailFormat.Html
+                                            myMessage.BodyEncoding = System.Text.Encoding.GetEncoding("windows-1251")
+                                            SmtpMail.Send(myMessage)
+                                        End While
                                         reader3.Close()
                                     End If
                                 End If

@@ -9,7 +9,7 @@ Imports System.Configuration
 ''' save redirects to the matching list.
 ''' </summary>
 Public Class ElreViaAdmClass
-    Inherits System.Web.UI.Page
+    Inherits AdmPage
 
     Dim cn1 As OleDbConnection
     Dim cmd1 As OleDbCommand
@@ -63,22 +63,6 @@ Public Class ElreViaAdmClass
                 SubmitEditBtn(Kind, pAct1, pID1)
             End If
         Next
-    End Sub
-
-    Sub PrintHeader(ByVal Title As String)
-        Response.Write("<html><head>")
-        Response.Write("<meta http-equiv=""Content-Type"" content=""text/html; charset=windows-1251"">")
-        Response.Write("<meta http-equiv=""Pragma"" content=""no-cache"">")
-        Response.Write("<TITLE>IXDEZO Intranet Site CMS</TITLE>")
-        Response.Write("<style>body, td {font: 8pt Tahoma}</style>")
-        Response.Write("</head>")
-        Response.Write("<body bgcolor=""#DCEBF6"" leftmargin=0 topmargin=0 marginwidth=0 marginheight=0>")
-        Response.Write("<table width=""90%"" border=0 cellspacing=0 cellpadding=10><tr><td>")
-        Response.Write("<table border=0 cellspacing=0 cellpadding=0><tr>")
-        Response.Write("<td><img src=""img/f_active_left.gif"" width=15 height=30 border=0></td>")
-        Response.Write("<td nowrap background=""img/f_active_bg.gif"">&nbsp;" & Title & "&nbsp;</td>")
-        Response.Write("<td><img src=""img/f_active_right.gif"" width=15 height=30 border=0></td>")
-        Response.Write("</tr></table>")
     End Sub
 
     ' The rows of a table, newest first, each linking to its edit form.
@@ -188,7 +172,7 @@ Public Class ElreViaAdmClass
         cn1 = New OleDbConnection(myConn1)
         cn1.Open()
         If TypeSave.StartsWith("savenew") Then
-            ID = NewID(Kind(0))
+            ID = NewID(cn1, Kind(0))
         End If
         Dim Columns As String = ""
         Dim Marks As String = ""
@@ -241,7 +225,7 @@ Public Class ElreViaAdmClass
         End While
         reader1.Close()
         If Trim(Request("interval0_intervalhourstart")) <> "" Then
-            Dim NewInterval As Integer = NewID("tbl_eventsintervals")
+            Dim NewInterval As Integer = NewID(cn1, "tbl_eventsintervals")
             cmd1 = New OleDbCommand("INSERT INTO tbl_eventsintervals (id, eventid) VALUES (?, ?)", cn1)
             cmd1.Parameters.AddWithValue("?", NewInterval)
             cmd1.Parameters.AddWithValue("?", EventID)
@@ -261,14 +245,4 @@ Public Class ElreViaAdmClass
         cmd1.Parameters.AddWithValue("?", IntervalID)
         cmd1.ExecuteNonQuery()
     End Sub
-
-    Function NewID(ByVal TableName As String) As Integer
-        NewID = 1
-        cmd1 = New OleDbCommand("SELECT MAX(id) FROM " & TableName, cn1)
-        reader1 = cmd1.ExecuteReader()
-        If reader1.Read() Then
-            If reader1.IsDBNull(0) = False Then NewID = reader1.GetInt32(0) + 1
-        End If
-        reader1.Close()
-    End Function
 End Class

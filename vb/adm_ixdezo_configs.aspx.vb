@@ -9,7 +9,7 @@ Imports System.IO
 ''' form or its save, and every save redirects to its form.
 ''' </summary>
 Public Class IxdezoConfigsClass
-    Inherits System.Web.UI.Page
+    Inherits AdmPage
 
     Dim cn1 As OleDbConnection
     Dim cmd1 As OleDbCommand
@@ -59,20 +59,8 @@ Public Class IxdezoConfigsClass
         End If
     End Sub
 
-    Sub PrintHeader(ByVal Title As String, ByVal SaveAct As String, ByVal Encoding As String)
-        Response.Write("<html><head>")
-        Response.Write("<meta http-equiv=""Content-Type"" content=""text/html; charset=windows-1251"">")
-        Response.Write("<meta http-equiv=""Pragma"" content=""no-cache"">")
-        Response.Write("<TITLE>IXDEZO Intranet Site CMS</TITLE>")
-        Response.Write("<style>body, td {font: 8pt Tahoma}</style>")
-        Response.Write("</head>")
-        Response.Write("<body bgcolor=""#DCEBF6"" leftmargin=0 topmargin=0 marginwidth=0 marginheight=0>")
-        Response.Write("<table width=""90%"" border=0 cellspacing=0 cellpadding=10><tr><td>")
-        Response.Write("<table border=0 cellspacing=0 cellpadding=0><tr>")
-        Response.Write("<td><img src=""img/f_active_left.gif"" width=15 height=30 border=0></td>")
-        Response.Write("<td nowrap background=""img/f_active_bg.gif"">&nbsp;" & Title & "&nbsp;</td>")
-        Response.Write("<td><img src=""img/f_active_right.gif"" width=15 height=30 border=0></td>")
-        Response.Write("</tr></table>")
+    Sub PrintForm(ByVal Title As String, ByVal SaveAct As String, ByVal Encoding As String)
+        PrintHeader(Title)
         Response.Write("<form action=""" & ScriptSelfName & """ method=""post""" & Encoding & ">")
         Response.Write("<input type=hidden name=""act"" value=""" & SaveAct & """>")
         Response.Write("<table width=""100%"" border=0 cellspacing=0 cellpadding=3 bgcolor=#EFF0EB>")
@@ -92,7 +80,7 @@ Public Class IxdezoConfigsClass
             If reader1.IsDBNull(0) = False Then ChairmanID = reader1.GetInt32(0)
         End If
         reader1.Close()
-        PrintHeader("Employees", "saveconfigsemployees", "")
+        PrintForm("Employees", "saveconfigsemployees", "")
         Response.Write("<tr><td>Chairman</td><td><select name=""chairmanid""><option value=""0"">Not selected</option>")
         cmd1 = New OleDbCommand("SELECT id, lname, fname, mname FROM tbl_employers ORDER BY lname, fname ASC", cn1)
         reader1 = cmd1.ExecuteReader()
@@ -107,7 +95,7 @@ Public Class IxdezoConfigsClass
 
     ' The working time of each day of the week.
     Sub DisplayCompany()
-        PrintHeader("Company work hours", "saveconfigscompany", "")
+        PrintForm("Company work hours", "saveconfigscompany", "")
         Response.Write("<tr><td>Day</td><td>Hour from</td><td>Minute from</td><td>Hour to</td><td>Minute to</td><td>Work day</td></tr>")
         cmd1 = New OleDbCommand("SELECT dayofweekid, hourstart, minutestart, hourend, minuteend, isworkday FROM tbl_work_time ORDER BY dayofweekid ASC", cn1)
         reader1 = cmd1.ExecuteReader()
@@ -125,7 +113,7 @@ Public Class IxdezoConfigsClass
 
     ' The header picture shown on the main page, and a field to upload another.
     Sub DisplayDesign()
-        PrintHeader("View of site", "saveconfigsdesign", " enctype=""multipart/form-data""")
+        PrintForm("View of site", "saveconfigsdesign", " enctype=""multipart/form-data""")
         cmd1 = New OleDbCommand("SELECT filemainheaderID FROM tbl_configs", cn1)
         reader1 = cmd1.ExecuteReader()
         If reader1.Read() Then
@@ -142,13 +130,7 @@ Public Class IxdezoConfigsClass
     Sub SaveHeaderPicture()
         Dim PostedFile As System.Web.HttpPostedFile = Request.Files("headerfile")
         If IsNothing(PostedFile) OrElse Path.GetFileName(PostedFile.FileName).Length = 0 Then Exit Sub
-        Dim IDFile As Integer = 1
-        cmd1 = New OleDbCommand("SELECT MAX(id) FROM tbl_files", cn1)
-        reader1 = cmd1.ExecuteReader()
-        If reader1.Read() Then
-            If reader1.IsDBNull(0) = False Then IDFile = reader1.GetInt32(0) + 1
-        End If
-        reader1.Close()
+        Dim IDFile As Integer = NewID(cn1, "tbl_files")
         PostedFile.SaveAs(ConfigurationSettings.AppSettings("FilesPath") & IDFile)
         cmd1 = New OleDbCommand("INSERT INTO tbl_files (id, NameOfFile, Description, SizeOfFile) VALUES (?, ?, '', ?)", cn1)
         cmd1.Parameters.AddWithValue("?", IDFile)

@@ -958,16 +958,7 @@ Public Class IXDEZOMailGroupsAdmClass
                         If (reader2.HasRows) Then
                             reader2.Read()
                             If Not (reader2.IsDBNull(0)) Then
-                                Dim myMessage As MailMessage = New MailMessage
-                                myMessage.To() = reader2.GetString(0)
-                                myMessage.From() = UserEMail
-                                myMessage.Subject() = mySpamSubject
-                                myMessage.Priority = MailPriority.High
-                                myMessage.Body() = mySpamBody & vbCrLf & vbCrLf
-                                myMessage.BodyFormat = MailFormat.Html
-                                myMessage.BodyEncoding = System.Text.Encoding.GetEncoding("windows-1251")
-
-                                SmtpMail.Send(myMessage)
+                                SendSpam(reader2.GetString(0), UserEMail, mySpamSubject, mySpamBody)
                             End If
                         End If
                         reader2.Close()
@@ -986,16 +977,7 @@ Public Class IXDEZOMailGroupsAdmClass
                                         If (reader3.HasRows) Then
                                             reader3.Read()
                                             If Not (reader3.IsDBNull(0)) Then
-                                                Dim myMessage As MailMessage = New MailMessage
-                                                myMessage.To() = reader3.GetString(0)
-                                                myMessage.From() = UserEMail
-                                                myMessage.Subject() = mySpamSubject
-                                                myMessage.Priority = MailPriority.High
-                                                myMessage.Body() = mySpamBody & vbCrLf & vbCrLf
-                                                myMessage.BodyFormat = MailFormat.Html
-                                                myMessage.BodyEncoding = System.Text.Encoding.GetEncoding("windows-1251")
-
-                                                SmtpMail.Send(myMessage)
+                                                SendSpam(reader3.GetString(0), UserEMail, mySpamSubject, mySpamBody)
                                             End If
                                         End If
                                         reader3.Close()
@@ -1006,15 +988,7 @@ Public Class IXDEZOMailGroupsAdmClass
                                         cmd3.Parameters.AddWithValue("?", reader2.GetInt32(0))
                                         reader3 = cmd3.ExecuteReader()
                                         While reader3.Read()
-                                            Dim myMessage As MailMessage = New MailMessage
-                                            myMessage.To() = reader3.GetString(0)
-                                            myMessage.From() = UserEMail
-                                            myMessage.Subject() = mySpamSubject
-                                            myMessage.Priority = MailPriority.High
-                                            myMessage.Body() = mySpamBody & vbCrLf & vbCrLf
-                                            myMessage.BodyFormat = MailFormat.Html
-                                            myMessage.BodyEncoding = System.Text.Encoding.GetEncoding("windows-1251")
-                                            SmtpMail.Send(myMessage)
+                                            SendSpam(reader3.GetString(0), UserEMail, mySpamSubject, mySpamBody)
                                         End While
                                         reader3.Close()
                                     End If
@@ -1036,4 +1010,17 @@ Public Class IXDEZOMailGroupsAdmClass
         Response.Redirect(ScriptSelfName & "?act=listspam")
     End Sub
 
+    ' Sends the message to one recipient, in HTML, from the sender's e-mail.
+    Public Sub SendSpam(ToAddress As String, FromAddress As String, Subject As String, Body As String)
+        Dim myMessage As MailMessage = New MailMessage
+        myMessage.To() = ToAddress
+        myMessage.From() = FromAddress
+        myMessage.Subject() = Subject
+        myMessage.Priority = MailPriority.High
+        myMessage.Body() = Body & vbCrLf & vbCrLf
+        myMessage.BodyFormat = MailFormat.Html
+        myMessage.BodyEncoding = System.Text.Encoding.GetEncoding("windows-1251")
+
+        SmtpMail.Send(myMessage)
+    End Sub
 End Class

@@ -39,6 +39,17 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub ANewResourceGroupSavedAsItsFormShowsItOpensInBooking()
+        Dim fields As New List(Of String) From {"isvisible", "on"}
+        For Each field As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(Site.Get("adm_elrevia.aspx?act=newresourcegroup"), "name=""(\w+)"" value=""([^""]*)""")
+            fields.AddRange({field.Groups(1).Value, If(field.Groups(1).Value = "resourcegroupname", "Parking", field.Groups(2).Value)})
+        Next
+        Site.Post("adm_elrevia.aspx", fields.ToArray())
+        Dim group As String = Site.Sql("SELECT id FROM tbl_resourcesgroups WHERE resourcegroupname='Parking'")
+        Assert.Contains("18:00", Site.Get("elrevia.aspx?act=viewresourcegroup&id=" & group))
+    End Sub
+
+    <Fact>
     Public Sub SettingsSetTheChairmanTheWorkingWeekAndTheHeaderPicture()
         Site.Sql("INSERT INTO tbl_employers (lname, fname, mname, eposition) VALUES ('Top', 'Tom', 'T', 'Head')")
         Dim chief As String = Site.Sql("SELECT id FROM tbl_employers WHERE lname='Top'")

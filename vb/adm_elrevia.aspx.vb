@@ -19,11 +19,11 @@ Public Class ElreViaAdmClass
     Dim ScriptSelfName As String = "adm_elrevia.aspx"
 
     ' Each kind of row: its table, list act, form act and name column,
-    ' then its form fields as column, label and type (text, int, date, bool or group:table:namecolumn).
+    ' then its form fields as column, label and type (text, int:default, date, bool or group:table:namecolumn).
     Dim ResourceGroup() As String = {"tbl_resourcesgroups", "listresourcesgroups", "resourcegroup", "resourcegroupname", _
         "resourcegroupname", "Name", "text", "resourcegroupdescription", "Description", "text", _
-        "resourcegrouptimehourfrom", "Working time from, hour", "int", "resourcegrouptimeminutefrom", "minute", "int", _
-        "resourcegrouptimehourto", "Working time to, hour", "int", "resourcegrouptimeminuteto", "minute", "int", _
+        "resourcegrouptimehourfrom", "Working time from, hour", "int:9", "resourcegrouptimeminutefrom", "minute", "int:0", _
+        "resourcegrouptimehourto", "Working time to, hour", "int:18", "resourcegrouptimeminuteto", "minute", "int:0", _
         "isvisible", "Visible", "bool", "isdeleted", "Deleted", "bool"}
     Dim Resource() As String = {"tbl_resources", "listresources", "resource", "resourcename", _
         "groupid", "Resource group", "group:tbl_resourcesgroups:resourcegroupname", "resourcename", "Name", "text", _
@@ -34,7 +34,7 @@ Public Class ElreViaAdmClass
         "isvisible", "Visible", "bool", "isdeleted", "Deleted", "bool"}
     Dim EventRow() As String = {"tbl_events", "listevents", "event", "eventname", _
         "groupid", "Event group", "group:tbl_eventsgroups:eventgroupname", "eventname", "Name", "text", _
-        "eventdescription", "Description", "text", "numberofpersons", "Number of persons", "int", _
+        "eventdescription", "Description", "text", "numberofpersons", "Number of persons", "int:0", _
         "eventdatefrom", "From (yyyy-mm-dd)", "date", "eventdateto", "To (yyyy-mm-dd)", "date", _
         "isMonday", "Monday", "bool", "isTuesday", "Tuesday", "bool", "isWednesday", "Wednesday", "bool", _
         "isThursday", "Thursday", "bool", "isFriday", "Friday", "bool", "isSaturday", "Saturday", "bool", _
@@ -86,7 +86,7 @@ Public Class ElreViaAdmClass
         Response.Write("</td></tr></table></body></html>")
     End Sub
 
-    ' The add or edit form. A new row, or an id with no row, starts from the table's defaults.
+    ' The add or edit form. A new row, or an id with no row, starts from the table's defaults (as site/schema.sql gives them).
     Sub DisplayFormEdit(ByVal Kind() As String, ByVal TypeForm As String, ByVal ID As Integer)
         Dim Values As New System.Collections.Hashtable
         cn1 = New OleDbConnection(myConn1)
@@ -131,6 +131,7 @@ Public Class ElreViaAdmClass
                 reader1.Close()
                 Response.Write("</select>")
             Else
+                If IsNothing(Value) And Kind(i + 2).StartsWith("int:") Then Value = Kind(i + 2).Substring(4)
                 If Kind(i + 2) = "date" And Not IsNothing(Value) And Not IsDBNull(Value) Then
                     Value = CDate(Value).ToString("yyyy-MM-dd")
                 End If

@@ -12,7 +12,8 @@ CREATE TABLE tbl_mg_empl (id INTEGER PRIMARY KEY, MailGroup_ID INTEGER, Empl_ID 
 CREATE TABLE tbl_sendedspam (id INTEGER PRIMARY KEY, spamsubject TEXT, spambody TEXT, spamdate DATETIME DEFAULT (datetime('now','localtime')));
 CREATE TABLE tbl_mg_spam (id INTEGER PRIMARY KEY, mailgroup_id INTEGER, spam_id INTEGER, issubmailgroup BOOLEAN DEFAULT 0);
 CREATE TABLE tbl_files_spam (id INTEGER PRIMARY KEY, file_id INTEGER, spam_id INTEGER);
-CREATE TABLE tbl_main_menu (id INTEGER PRIMARY KEY, parentid INTEGER DEFAULT 0, type TEXT, itemname TEXT, itemimage TEXT, itemurl TEXT, ordr INTEGER DEFAULT 0, isvisible BOOLEAN DEFAULT 1, isdisable BOOLEAN DEFAULT 0, isdeleted BOOLEAN DEFAULT 0, IsBgLine BOOLEAN DEFAULT 0, rmExpDir TEXT DEFAULT 'down');
+-- No page sets rmExpDir: a top-level item's submenu opens down under the bar, a deeper one to the right.
+CREATE TABLE tbl_main_menu (id INTEGER PRIMARY KEY, parentid INTEGER DEFAULT 0, type TEXT, itemname TEXT, itemimage TEXT, itemurl TEXT, ordr INTEGER DEFAULT 0, isvisible BOOLEAN DEFAULT 1, isdisable BOOLEAN DEFAULT 0, isdeleted BOOLEAN DEFAULT 0, IsBgLine BOOLEAN DEFAULT 0, rmExpDir TEXT GENERATED ALWAYS AS (CASE parentid WHEN 0 THEN 'down' ELSE 'right' END));
 CREATE TABLE tbl_news_groups (id INTEGER PRIMARY KEY, ordr INTEGER DEFAULT 0, groupname TEXT, groupdescription TEXT, datevisible DATETIME, isvisible BOOLEAN DEFAULT 1, isdeleted BOOLEAN DEFAULT 0);
 CREATE TABLE tbl_news (id INTEGER PRIMARY KEY, groupid INTEGER, newstitle TEXT, newsbody TEXT, datevisible DATETIME, isvisible BOOLEAN DEFAULT 1, isdeleted BOOLEAN DEFAULT 0);
 CREATE TABLE tbl_tickets_categories (id INTEGER PRIMARY KEY, parentid INTEGER DEFAULT 0, cname TEXT, cdescription TEXT, ndays INTEGER DEFAULT 0, nhours INTEGER DEFAULT 0, nminutes INTEGER DEFAULT 0, isvisible BOOLEAN DEFAULT 1, isdeleted BOOLEAN DEFAULT 0);

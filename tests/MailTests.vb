@@ -51,4 +51,14 @@ Public Class MailTests
         Dim spam As String = Site.Sql("SELECT id FROM tbl_sendedspam WHERE spamsubject='Gig tonight'")
         Assert.Contains("At nine", Site.Get("adm_ixdezo_mailgroups.aspx?act=formcreatespam&id=" & spam))
     End Sub
+
+    <Fact>
+    Public Sub AMailingThatFailsWithAReaderOpenLeavesTheDatabaseWritable()
+        Dim group As String = MakeGroup("Gang")
+        Dim failed As Exception = Assert.ThrowsAny(Of Exception)(Function() Site.PostFile("adm_ixdezo_mailgroups.aspx", {"act", "sendnewspam", "id", "0",
+            "spamsubject", "No sender", "spambody", "b", "mg_emails", group & " (mailgroup)"}, "spamfile1", "", New Byte() {}, "DOM\nomail"))
+        Assert.StartsWith("500", failed.Message)
+        Assert.Equal("REDIRECT /adm_ixdezo_mailgroups.aspx?act=listmailgroups", Site.PostFile("adm_ixdezo_mailgroups.aspx", {"act", "savenewmailgroup", "id", "0",
+            "mailgroupname", "After", "mailgroupdescription", ""}, "none", "", New Byte() {}))
+    End Sub
 End Class

@@ -28,4 +28,13 @@ Public Class ShellTests
         ' A side menu asked for under another tab pair writes nothing.
         Assert.DoesNotContain("adm_elrevia.aspx", Site.Get("Default.aspx?act=menubooking&tabset=0&subtabset=3"))
     End Sub
+
+    <Fact>
+    Public Sub DateFormsPreselectTheCurrentYear()
+        Site.Sql("INSERT INTO tbl_resourcesgroups (resourcegroupname) VALUES ('Rooms')")
+        Dim year As String = "<option value=""" & Today.Year & """ selected>"
+        Assert.Contains(year, Site.Get("prilevio.aspx?act=newticketframe&id=0", "DOM\dee"))
+        Assert.Contains(year, Site.Get("elrevia.aspx?act=viewresourcegroup&id=" & Site.Sql("SELECT MAX(id) FROM tbl_resourcesgroups")))
+        Assert.Contains(year, Site.Get("adm_garsalor.aspx?act=newnews"))
+    End Sub
 End Class

@@ -62,4 +62,18 @@ Public Class TicketsTests
         Assert.Contains("<b>CLOSED</b>", edit)
         Assert.Contains("Replaced", edit)
     End Sub
+
+    <Fact>
+    Public Sub ADeadlineCountsOnlyTheWorkingHours()
+        ' Friday 14:50 plus 5 h 45 min over Monday to Friday 9:00-18:00 is Monday 11:35.
+        Site.Sql("INSERT INTO tbl_tickets_categories (parentid, cname, nhours, nminutes) VALUES (0, 'Servers', 5, 45);" &
+                 "INSERT INTO tbl_tickets (tcategory, tstatus, tproblem, tdatestart) VALUES ('Servers', 'open', 'Down', '2026-12-18 14:50:00')")
+        Dim form As String = Site.Get("prilevio.aspx?act=editticketframe&id=" & Site.Sql("SELECT MAX(id) FROM tbl_tickets") &
+            "&categoryid=" & Site.Sql("SELECT MAX(id) FROM tbl_tickets_categories"), "DOM\dee")
+        Dim redline As New List(Of String)
+        For Each field As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(form, "name=""ticket_(\w+)_redline"">.*?value=""(\d+)"" selected")
+            redline.Add(field.Groups(1).Value & "=" & field.Groups(2).Value)
+        Next
+        Assert.Equal("day=21 month=12 year=2026 hour=11 minute=35", String.Join(" ", redline))
+    End Sub
 End Class

@@ -49,6 +49,7 @@ Public Class PrileVioAdmClass
             parentid = 0
         End If
 
+        If act = "movecategory" Then act = "editcategory"
         If act = "newcategory" Or act = "editcategory" Then
             DisplayFormEditCategory(act, id, parentid)
         ElseIf act = "newprior" Or act = "editprior" Then

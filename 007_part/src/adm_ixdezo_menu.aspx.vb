@@ -52,6 +52,7 @@ Public Class IXDEZOMenuAdmClass
             strParentID = 0
         End If
 
+        If TypeAction = "movemenu" Then TypeAction = "editmenu"
         If ((TypeAction = "newmenu") Or (TypeAction = "editmenu")) Then
             Call DisplayFormEditMenu(TypeAction, strID, strParentID)
         ElseIf (TypeAction = "listmenu") Then

@@ -21,7 +21,7 @@ Public Class GarsaLorAdmClass
     Private i as Integer
     Private DayOfMonth() as String = New String(31) {"","01","02","03","04","05","06","07","08","09","10","11","12","13","14","15","16","17","18","19","20","21","22","23","24","25","26","27","28","29","30","31"}
     Private MonthNames() as String = New String(12) {"","January","February","March","April","May","June","July","August","September","October","November","December"}
-    Private Years() as String = New String(11) {"","2005","2006","2007","2008","2009","2010","2011","2012","2013","2014","2015"}
+    Private Years() as String = New String() {""}.Concat(Enumerable.Range(Today.Year - 5, 11).Select(Function(y) CStr(y))).ToArray()
     Private Hours() as String = New String(24) {"","00","01","02","03","04","05","06","07","08","09","10","11","12","13","14","15","16","17","18","19","20","21","22","23"}
     Private Minutes() as String = New String(12) {"","00","05","10","15","20","25","30","35","40","45","50","55"}
     Private MonthNamesShot() as String = New String(12) {"","Jan","Feb","Mar","Apr","May","Jun","Jul","Aug","Sep","Oct","Nov","Dec"}

@@ -1,5 +1,6 @@
 using System;
 using System.Data.OleDb;
+using System.Linq;
 using System.Web;
 using Microsoft.VisualBasic;
 
@@ -35,7 +36,7 @@ public class ElreViaClass : System.Web.UI.Page
     "10","11","12","13","14","15","16","17","18","19","20","21","22","23","24","25","26","27","28","29","30","31"};
     String[] MonthNames = new String[13] {"","January","February","March","April","May","June",
     "July","August","September","October","November","December"};
-    String[] Years =  new String[12] {"","2005","2006","2007","2008","2009","2010","2011","2012","2013","2014","2015"};
+    String[] Years = new[] { "" }.Concat(Enumerable.Range(DateTime.Today.Year - 5, 11).Select(y => y.ToString())).ToArray();
     String[] Hours = new String[25]{"","00","01","02","03","04","05","06","07","08","09",
     		"10","11","12","13","14","15","16","17","18","19","20","21","22","23"};
     String[] Minutes = new String[13]{"","00","05","10","15","20","25","30","35","40","45","50","55"};

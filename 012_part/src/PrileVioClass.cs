@@ -1,5 +1,6 @@
 using System;
 using System.Configuration;
+using System.Linq;
 using System.ComponentModel;
 using System.Data;
 using System.Data.OleDb;
@@ -40,7 +41,7 @@ public class PrileVioClass : System.Web.UI.Page
     int[] ids;
     string[] DayOfMonth = { "", "01", "02", "03", "04", "05", "06", "07", "08", "09", "10", "11", "12", "13", "14", "15", "16", "17", "18", "19", "20", "21", "22", "23", "24", "25", "26", "27", "28", "29", "30", "31" };
     string[] MonthNames = { "", "January", "February", "March", "April", "May", "June", "July", "August", "September", "October", "November", "December" };
-    string[] Years = { "", "2005", "2006", "2007", "2008", "2009", "2010", "2011", "2012", "2013", "2014", "2015" };
+    string[] Years = new[] { "" }.Concat(Enumerable.Range(DateTime.Today.Year - 5, 11).Select(y => y.ToString())).ToArray();
     string[] Hours = { "", "00", "01", "02", "03", "04", "05", "06", "07", "08", "09", "10", "11", "12", "13", "14", "15", "16", "17", "18", "19", "20", "21", "22", "23" };
     string[] Minutes = { "", "00", "05", "10", "15", "20", "25", "30", "35", "40", "45", "50", "55" };
     string[] MonthNamesShot = { "", "Jan", "Feb", "Mar", "Apr", "May", "Jun", "Jul", "Aug", "Sep", "Oct", "Nov", "Dec" };
@@ -474,7 +475,7 @@ public class PrileVioClass : System.Web.UI.Page
                     {
                         if (WorkTime[(int)RedLine.DayOfWeek, 5] == 0)
                             RedLine = RedLine.AddDays(1);
-                        if ((RedLine.Hour < WorkTime[(int)RedLine.DayOfWeek, 1]) | (RedLine.Hour > WorkTime[(int)RedLine.DayOfWeek, 3]))
+                        if ((RedLine.Hour < WorkTime[(int)RedLine.DayOfWeek, 1]) | (RedLine.Hour >= WorkTime[(int)RedLine.DayOfWeek, 3]))
                             RedLine = RedLine.AddHours(1);
                     }
                 }

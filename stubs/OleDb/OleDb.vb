@@ -16,7 +16,8 @@ Namespace System.Data.OleDb
 
         Public Sub New(ByVal connectionString As String)
             Dim source As String = Regex.Match(connectionString, "Data Source\s*=\s*([^;]*)", RegexOptions.IgnoreCase).Groups(1).Value
-            Inner = New SqliteConnection("Data Source=" & source.Trim())
+            ' WAL lets other connections write while a reader is open, as Jet does.
+            Inner = New SqliteConnection("Data Source=" & source.Trim() & ";Journal Mode=WAL")
         End Sub
 
         Public Sub Open()

@@ -60,4 +60,12 @@ Public Class NewsTests
         Assert.DoesNotContain("Not yet", Site.Get("garsalor.aspx"))
         Assert.DoesNotContain("Not yet body", Site.Get("garsalor.aspx?act=viewnews&id=" & id))
     End Sub
+
+    <Fact>
+    Public Sub CyrillicTextPostedInTheFormsEncodingIsStoredAndShownBack()
+        AddGroup("Cyrillic", "0")
+        AddNews(Site.Sql("SELECT id FROM tbl_news_groups WHERE groupname='Cyrillic'"), "Привет", "2015")
+        Assert.Equal(BitConverter.ToString(Text.Encoding.UTF8.GetBytes("Привет")).Replace("-", ""), Site.Sql("SELECT hex(newstitle) FROM tbl_news WHERE groupid=(SELECT id FROM tbl_news_groups WHERE groupname='Cyrillic')"))
+        Assert.Contains("Привет", Site.Get("garsalor.aspx"))
+    End Sub
 End Class

@@ -37,4 +37,11 @@ Public Class ShellTests
         Assert.Contains(year, Site.Get("elrevia.aspx?act=viewresourcegroup&id=" & Site.Sql("SELECT MAX(id) FROM tbl_resourcesgroups")))
         Assert.Contains(year, Site.Get("adm_garsalor.aspx?act=newnews"))
     End Sub
+
+    <Fact>
+    Public Sub ARequestWithoutCredentialsIsAskedToSignIn()
+        Dim failed As Net.WebException = Assert.Throws(Of Net.WebException)(Sub() Net.WebRequest.Create("http://127.0.0.1:" & Site.Port & "/IOS.aspx").GetResponse())
+        Assert.Equal(Net.HttpStatusCode.Unauthorized, DirectCast(failed.Response, Net.HttpWebResponse).StatusCode)
+        Assert.Equal("Basic realm=""Intranet""", failed.Response.Headers("WWW-Authenticate"))
+    End Sub
 End Class

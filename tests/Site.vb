@@ -11,6 +11,10 @@ Public Class Site
     Public ReadOnly Root As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Site).Assembly.Location), "..", ".."))
     Public ReadOnly Run As String = Path.Combine(Path.GetTempPath(), "intranet-tests-" & Process.GetCurrentProcess().Id)
     Public ReadOnly Port As Integer = 18080
+    ' The pages' encoding, in which a browser posts their forms.
+    Public Shared ReadOnly Windows1251 As Encoding = Encoding.GetEncoding(1251)
+    ' The user whom requests are signed in as unless a test names another ("" for none).
+    Public Const SignedIn As String = "DOM\admin"
 
     Public Sub New()
         If Directory.Exists(Run) Then Directory.Delete(Run, True)
@@ -50,7 +54,7 @@ Public Class Site
             response = DirectCast(ex.Response, HttpWebResponse)
         End Try
         Using response
-            Using reader As New StreamReader(response.GetResponseStream(), Encoding.UTF8)
+            Using reader As New StreamReader(response.GetResponseStream(), Windows1251)
                 Dim body As String = reader.ReadToEnd()
                 If response.StatusCode >= 300 And response.StatusCode < 400 Then Return "REDIRECT " & response.Headers("Location")
                 If response.StatusCode >= 400 Then Throw New Exception(CStr(CInt(response.StatusCode)) & ": " & body)
@@ -59,23 +63,23 @@ Public Class Site
         End Using
     End Function
 
-    Public Function [Get](ByVal pathAndQuery As String, Optional ByVal user As String = "") As String
+    Public Function [Get](ByVal pathAndQuery As String, Optional ByVal user As String = SignedIn) As String
         Return Send(Open(pathAndQuery, user))
     End Function
 
     ' Posts the fields as a form; pairs are name, value, name, value...
-    Public Function Post(ByVal pathAndQuery As String, ByVal fields() As String, Optional ByVal user As String = "") As String
+    Public Function Post(ByVal pathAndQuery As String, ByVal fields() As String, Optional ByVal user As String = SignedIn) As String
         Dim body As New StringBuilder
         For i As Integer = 0 To fields.Length - 1 Step 2
             If body.Length > 0 Then body.Append("&")
-            body.Append(Uri.EscapeDataString(fields(i)) & "=" & Uri.EscapeDataString(fields(i + 1)))
+            body.Append(Web.HttpUtility.UrlEncode(fields(i), Windows1251) & "=" & Web.HttpUtility.UrlEncode(fields(i + 1), Windows1251))
         Next
-        Return PostBody(pathAndQuery, "application/x-www-form-urlencoded", Encoding.UTF8.GetBytes(body.ToString()), user)
+        Return PostBody(pathAndQuery, "application/x-www-form-urlencoded", Encoding.ASCII.GetBytes(body.ToString()), user)
     End Function
 
     ' Posts the fields and one file as multipart/form-data, as a browser posts a form with a file input.
     Public Function PostFile(ByVal pathAndQuery As String, ByVal fields() As String, ByVal fileField As String, ByVal fileName As String,
-                             ByVal file() As Byte, Optional ByVal user As String = "") As String
+                             ByVal file() As Byte, Optional ByVal user As String = SignedIn) As String
         Dim boundary As String = "----intranet-test"
         Dim text As New StringBuilder
         For i As Integer = 0 To fields.Length - 1 Step 2
@@ -84,7 +88,7 @@ Public Class Site
         text.Append("--" & boundary & vbCrLf & "Content-Disposition: form-data; name=""" & fileField & """; filename=""" & fileName & """" & vbCrLf &
                     "Content-Type: image/jpeg" & vbCrLf & vbCrLf)
         Dim body As New MemoryStream
-        Dim head() As Byte = Encoding.UTF8.GetBytes(text.ToString())
+        Dim head() As Byte = Windows1251.GetBytes(text.ToString())
         Dim tail() As Byte = Encoding.UTF8.GetBytes(vbCrLf & "--" & boundary & "--" & vbCrLf)
         body.Write(head, 0, head.Length)
         body.Write(file, 0, file.Length)
@@ -102,8 +106,10 @@ Public Class Site
 
     ' Gets a picture that a page serves.
     Public Function GetImage(ByVal pathAndQuery As String) As Drawing.Image
-        Using client As New WebClient
-            Return Drawing.Image.FromStream(New MemoryStream(client.DownloadData("http://127.0.0.1:" & Port & "/" & pathAndQuery)))
+        Dim picture As New MemoryStream
+        Using response As WebResponse = Open(pathAndQuery, SignedIn).GetResponse()
+            response.GetResponseStream().CopyTo(picture)
+            Return Drawing.Image.FromStream(picture)
         End Using
     End Function
 

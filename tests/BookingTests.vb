@@ -6,9 +6,11 @@ Public Class BookingTests
         Me.Site = site
     End Sub
 
-    Private Function Book(ByVal resource As String, ByVal group As String, ByVal hourFrom As String, ByVal hourTo As String, ByVal name As String) As String
+    ' The end date is posted as the form shows it, hidden unless "Till" is ticked.
+    Private Function Book(ByVal resource As String, ByVal group As String, ByVal hourFrom As String, ByVal hourTo As String, ByVal name As String,
+                          Optional ByVal dayFrom As String = "9") As String
         Return Site.Post("elrevia.aspx", {"act", "submitnewresourcereservation", "id", group, "resource_id", resource, "redirect", "viewresource",
-            "resourcebusy_day_from", "9", "resourcebusy_month_from", "7", "resourcebusy_year_from", "2014",
+            "resourcebusy_day_from", dayFrom, "resourcebusy_month_from", "7", "resourcebusy_year_from", "2014",
             "resourcebusy_day_to", "9", "resourcebusy_month_to", "7", "resourcebusy_year_to", "2014",
             "resourcebusy_hour_from", hourFrom, "resourcebusy_minute_from", "0", "resourcebusy_hour_to", hourTo, "resourcebusy_minute_to", "0",
             "resourcebusyname", name, "resourcebusydescription", ""}, "DOM\kim")
@@ -31,7 +33,9 @@ Public Class BookingTests
         Assert.Equal("Resource Busy", Book(ids(0), ids(1), "11", "13", "Clash"))
         Assert.Equal("Resource Busy", Book(ids(0), ids(1), "19", "21", "Late"))
         Assert.Equal("REDIRECT /elrevia.aspx?act=viewresource&id=" & ids(0), Book(ids(0), ids(1), "12", "13", "Next"))
-        Assert.Equal("Audit,Next", Site.Sql("SELECT GROUP_CONCAT(resourcebusyname) FROM tbl_resourcesbusy WHERE resourceid=" & ids(0)))
+        Assert.Equal("REDIRECT /elrevia.aspx?act=viewresource&id=" & ids(0), Book(ids(0), ids(1), "10", "12", "Review", "10"))
+        Assert.Equal("Audit,Next,Review", Site.Sql("SELECT GROUP_CONCAT(resourcebusyname) FROM tbl_resourcesbusy WHERE resourceid=" & ids(0)))
+        Assert.Equal("2014-07-10 00:00:00", Site.Sql("SELECT resourcebusydate FROM tbl_resourcesbusy WHERE resourcebusyname='Review'"))
         Assert.Contains("10.00-12.00 Kay Kim", Site.Get("elrevia.aspx?act=viewresource&id=" & ids(0) & "&resourcebusy_day_from=9&resourcebusy_month_from=7&resourcebusy_year_from=2014"))
     End Sub
 

@@ -40,6 +40,12 @@ Public Class EmployeesTests
         SaveUser(row(0), "Tally", "Eve", "-1", "Cashier", "DOM\eve", "", New Byte() {})
         Assert.Equal("Cashier|" & row(1), Site.Sql("SELECT eposition, photoid FROM tbl_employers WHERE id=" & row(0)))
         Assert.Equal("Error, file not found!", Site.Get("showphoto.aspx?id=99999"))
+        SaveUser("0", "Plain", "Pat", "-1", "Clerk", "DOM\pat", "", New Byte() {})
+        Dim pat As String = Site.Sql("SELECT id FROM tbl_employers WHERE lname='Plain'")
+        SaveUser(pat, "Plain", "Pat", "-1", "Clerk", "DOM\pat", "pat.jpg", Site.Jpeg(200, 200))
+        Using photo As Drawing.Image = Site.GetImage("showphoto.aspx?id=" & Site.Sql("SELECT photoid FROM tbl_employers WHERE id=" & pat))
+            Assert.Equal(New Drawing.Size(200, 200), photo.Size)
+        End Using
     End Sub
 
     <Fact>

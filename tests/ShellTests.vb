@@ -11,9 +11,12 @@ Public Class ShellTests
         Dim frameset As String = Site.Get("Default.aspx")
         Assert.Contains("SRC=""?act=mainmenu""", frameset)
         Assert.Contains("SRC=""?act=menuusers""", frameset)
+        Assert.Contains("SRC=""adm_ixdezo_employees.aspx?act=listusers""", frameset)
         Dim tabs As String = Site.Get("Default.aspx?act=mainmenu&tabset=0&subtabset=2")
         Assert.Contains("parent.left.location='?act=menubooking&tabset=0&subtabset=2'", tabs)
         Assert.Contains("?act=menunews&tabset=0&subtabset=4", tabs)
+        Assert.Contains("parent.right.location='adm_elrevia.aspx?act=listresourcesgroups", tabs)
+        Assert.Contains("parent.right.location='adm_ixdezo_configs.aspx?act=listconfigsemployees'", tabs)
         Dim menus As New Dictionary(Of String, String) From {
             {"menuusers&tabset=0&subtabset=0", "adm_ixdezo_employees.aspx?act=listusers"},
             {"menumailgroups&tabset=0&subtabset=1", "adm_ixdezo_mailgroups.aspx?act=formcreatespam"},

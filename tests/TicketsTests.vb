@@ -18,6 +18,7 @@ Public Class TicketsTests
         Dim parent As String = Site.Sql("SELECT id FROM tbl_tickets_categories WHERE cname='Network'")
         SaveCategory("0", "Wifi", parent, "2")
         Dim child As String = Site.Sql("SELECT id FROM tbl_tickets_categories WHERE cname='Wifi'")
+        Assert.DoesNotContain("&nbsp;Wifi</option>", Site.Get("adm_prilevio.aspx?act=editcategory&id=" & parent))
         Assert.Equal("0", Site.Sql("SELECT parentid FROM tbl_tickets_categories WHERE id=" & parent))
         Assert.Contains("<option value=""" & parent & """ selected>Network", Site.Get("adm_prilevio.aspx?act=editcategory&id=" & child))
         SaveCategory(child, "Wireless", parent, "3")
@@ -25,6 +26,7 @@ Public Class TicketsTests
         Assert.Contains(">Wireless</a>", Site.Get("adm_prilevio.aspx?act=listcategories&id=" & parent))
         Assert.Equal("REDIRECT /adm_prilevio.aspx?act=listcategories", Site.Get("adm_prilevio.aspx?act=deletecategory&id=" & child))
         Assert.Equal("1|3", Site.Sql("SELECT isdeleted, nhours FROM tbl_tickets_categories WHERE id=" & child))
+        Assert.Contains("Category tree", Site.Get("adm_prilevio.aspx?act=listcategories&id=" & child))
 
         Assert.Equal("REDIRECT /adm_prilevio.aspx?act=listprior", Site.Post("adm_prilevio.aspx", {"act", "savenewprior", "id", "0",
             "priorname", "Blocker", "priordescription", "Stops work", "priorcolor", "red"}))
@@ -60,7 +62,22 @@ Public Class TicketsTests
         Assert.Equal("closed|1", Site.Sql("SELECT tstatus, tdateclosed IS NOT NULL FROM tbl_tickets WHERE id=" & ticket))
         Dim edit As String = Site.Get("prilevio.aspx?act=editticketframe&id=" & ticket, "DOM\dee")
         Assert.Contains("<b>CLOSED</b>", edit)
+        Assert.Contains("<option selected>closed</option>", edit)
         Assert.Contains("Replaced", edit)
+    End Sub
+
+    <Fact>
+    Public Sub QuotesAndAmpersandsInNamesAreShownAsTyped()
+        Site.Sql("INSERT INTO tbl_employers (lname, fname, mname, winlogin) VALUES ('Bell', 'Bo', 'B', 'DOM\bo');" &
+                 "INSERT INTO tbl_tickets (tcategory, tstatus, tproblem, tdateredline, assignto, tperson, tuser) VALUES ('Bob''s R&D', 'open', 'Slow', '2026-01-01', 'DOM\bo', 'DOM\bo', 'DOM\bo')")
+        SaveCategory("0", "Bob's R&D", "-1", "1")
+        Dim id As String = Site.Sql("SELECT id FROM tbl_tickets_categories WHERE cname='Bob''s R&D'")
+        Assert.Contains("value=""Bob&#39;s R&amp;D""", Site.Get("adm_prilevio.aspx?act=editcategory&id=" & id))
+        Assert.Contains(">Bob&#39;s R&amp;D</a>", Site.Get("adm_prilevio.aspx?act=listcategories"))
+        Assert.Contains("value='Bob&#39;s R&amp;D'", Site.Get("prilevio.aspx?act=newticketframe&id=0&categoryid=" & id, "DOM\bo"))
+        Assert.Contains("<td>Bob&#39;s R&amp;D</td>", Site.Get("prilevio.aspx?act=listtickets", "DOM\bo"))
+        Site.Post("adm_prilevio.aspx", {"act", "savenewprior", "id", "0", "priorname", "Bob's", "priordescription", "19"" screen", "priorcolor", "gray"})
+        Assert.Contains("<td>Bob&#39;s</td><td width=2> </td><td>19&quot; screen</td>", Site.Get("adm_prilevio.aspx?act=listprior"))
     End Sub
 
     <Fact>

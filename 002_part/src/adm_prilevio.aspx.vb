@@ -190,9 +190,9 @@ Public Class PrileVioAdmClass
         Response.Write("		<table width=""100%"" border=0 cellspacing=0 cellpadding=3>")
 
         Response.Write("			<tr><td width=100%>" & " Category Name" & "</td></tr>")
-        Response.Write("			<tr><td width=100%><input value=""" & categoryname & """ type=""text"" id=""categoryname"" name=""categoryname"" style=""width: 100%"" maxlength=250></td></tr>")
+        Response.Write("			<tr><td width=100%><input value=""" & Server.HtmlEncode(categoryname) & """ type=""text"" id=""categoryname"" name=""categoryname"" style=""width: 100%"" maxlength=250></td></tr>")
         Response.Write("			<tr><td width=100%>" & " Description" & "</td></tr>")
-        Response.Write("			<tr><td width=100%><input value=""" & categorydescription & """ type=""text"" id=""categorydescription"" name=""categorydescription"" style=""width: 100%"" maxlength=250></td></tr>")
+        Response.Write("			<tr><td width=100%><input value=""" & Server.HtmlEncode(categorydescription) & """ type=""text"" id=""categorydescription"" name=""categorydescription"" style=""width: 100%"" maxlength=250></td></tr>")
 
         Response.Write("			<tr><td width=100%>" & " Parent category <select id=""category_parent_id"" name=""category_parent_id"">")
         Response.Write("			<option value=""-1"">Root</option>")
@@ -208,7 +208,7 @@ Public Class PrileVioAdmClass
                     If reader1.GetInt32(0) <> ID Then
                         Response.Write("<option value=""" & reader1.GetInt32(0) & """")
                         If reader1.GetInt32(0) = curr_parent_id Then Response.Write(" selected")
-                        Response.Write(">" & reader1.GetString(2) & "</option>")
+                        Response.Write(">" & Server.HtmlEncode(reader1.GetString(2)) & "</option>")
                     End If
 
                     myQuery2 = "SELECT id, parentid, cname FROM tbl_tickets_categories WHERE isdeleted=FALSE AND parentid=" & reader1.GetInt32(0) & " ORDER BY cname ASC"
@@ -217,10 +217,10 @@ Public Class PrileVioAdmClass
                     If reader2.HasRows Then
                         Do While reader2.Read()
                             If Not reader2.IsDBNull(0) And Not reader2.IsDBNull(1) And Not reader2.IsDBNull(2) Then
-                                If reader2.GetInt32(0) <> ID Then
+                                If reader2.GetInt32(0) <> ID And reader1.GetInt32(0) <> ID Then
                                     Response.Write("<option value=""" & reader2.GetInt32(0) & """")
                                     If reader2.GetInt32(0) = curr_parent_id Then Response.Write(" selected")
-                                    Response.Write(">&nbsp;&nbsp;&nbsp;&nbsp;" & reader2.GetString(2) & "</option>")
+                                    Response.Write(">&nbsp;&nbsp;&nbsp;&nbsp;" & Server.HtmlEncode(reader2.GetString(2)) & "</option>")
                                 End If
 
                                 myQuery3 = "SELECT id, parentid, cname FROM tbl_tickets_categories WHERE isdeleted=FALSE AND parentid=" & reader2.GetInt32(0) & " ORDER BY cname ASC"
@@ -230,10 +230,10 @@ Public Class PrileVioAdmClass
                                 If reader3.HasRows Then
                                     Do While reader3.Read()
                                         If Not reader3.IsDBNull(0) And Not reader3.IsDBNull(1) And Not reader3.IsDBNull(2) Then
-                                            If reader3.GetInt32(0) <> ID Then
+                                            If reader3.GetInt32(0) <> ID And reader2.GetInt32(0) <> ID And reader1.GetInt32(0) <> ID Then
                                                 Response.Write("<option value=""" & reader3.GetInt32(0) & """")
                                                 If reader3.GetInt32(0) = curr_parent_id Then Response.Write(" selected")
-                                                Response.Write(">&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;" & reader3.GetString(2) & "</option>")
+                                                Response.Write(">&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;" & Server.HtmlEncode(reader3.GetString(2)) & "</option>")
                                             End If
 
                                             myQuery4 = "SELECT id, parentid, cname FROM tbl_tickets_categories WHERE isdeleted=FALSE AND parentid=" & reader3.GetInt32(0) & " ORDER BY cname ASC"
@@ -242,10 +242,10 @@ Public Class PrileVioAdmClass
                                             If reader4.HasRows Then
                                                 Do While reader4.Read()
                                                     If Not reader4.IsDBNull(0) And Not reader4.IsDBNull(1) And Not reader4.IsDBNull(2) Then
-                                                        If reader4.GetInt32(0) <> ID Then
+                                                        If reader4.GetInt32(0) <> ID And reader3.GetInt32(0) <> ID And reader2.GetInt32(0) <> ID And reader1.GetInt32(0) <> ID Then
                                                             Response.Write("<option value=""" & reader4.GetInt32(0) & """")
                                                             If reader4.GetInt32(0) = curr_parent_id Then Response.Write(" selected")
-                                                            Response.Write(">&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;" & reader4.GetString(2) & "</option>")
+                                                            Response.Write(">&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;" & Server.HtmlEncode(reader4.GetString(2)) & "</option>")
                                                         End If
                                                     End If
                                                 Loop
@@ -414,6 +414,8 @@ Public Class PrileVioAdmClass
                 ReDim Preserve ids(i)
                 ids(i) = curr_id
                 i = i + 1
+            Else
+                curr_id = 0
             End If
             reader1.Close()
         Loop
@@ -462,7 +464,7 @@ Public Class PrileVioAdmClass
                     tree = tree & "<a href=""" & ScriptSelfName & "?act=editcategory&ID=" & reader1.GetInt32(0) & """><IMG src=""img/tickets/bluedoc.gif"" onMouseOver=(this.src=""" & "img/tickets/reddoc.gif" & """) onMouseOut=(this.src=""" & "img/tickets/bluedoc.gif" & """) border=0></A>"
                 End If
 
-                tree = tree & "<td valign=bottom nowrap>&nbsp;<a href=""" & ScriptSelfName & "?act=editcategory&id=" & reader1.GetInt32(0) & """>" & reader1.GetString(1) & "</a> &middot; &nbsp;&nbsp;&nbsp;&nbsp;"
+                tree = tree & "<td valign=bottom nowrap>&nbsp;<a href=""" & ScriptSelfName & "?act=editcategory&id=" & reader1.GetInt32(0) & """>" & Server.HtmlEncode(reader1.GetString(1)) & "</a> &middot; &nbsp;&nbsp;&nbsp;&nbsp;"
 
                 tree = tree & "<a href=""" & ScriptSelfName & "?act=editcategory&id=" & reader1.GetInt32(0) & """><img src=""img/tickets/edit.gif"" border=0 alt=""Edit""></a>"
                 tree = tree & "<a href=""" & ScriptSelfName & "?act=deletecategory&id=" & reader1.GetInt32(0) & """><img src=""img/tickets/delete.gif"" border=0 alt=""Delete""></a>"
@@ -512,7 +514,7 @@ Public Class PrileVioAdmClass
                                     tree = tree & "<a href=""" & ScriptSelfName & "?act=editcategory&ID=" & reader2.GetInt32(0) & """><IMG src=""img/tickets/bluedoc.gif"" onMouseOver=(this.src=""" & "img/tickets/reddoc.gif" & """) onMouseOut=(this.src=""" & "img/tickets/bluedoc.gif" & """) border=0></A>"
                                 End If
 
-                                tree = tree & "<td valign=bottom nowrap>&nbsp;<a href=""" & ScriptSelfName & "?act=editcategory&id=" & reader2.GetInt32(0) & """>" & reader2.GetString(1) & "</a> &middot; &nbsp;&nbsp;&nbsp;&nbsp;"
+                                tree = tree & "<td valign=bottom nowrap>&nbsp;<a href=""" & ScriptSelfName & "?act=editcategory&id=" & reader2.GetInt32(0) & """>" & Server.HtmlEncode(reader2.GetString(1)) & "</a> &middot; &nbsp;&nbsp;&nbsp;&nbsp;"
 
                                 tree = tree & "<a href=""" & ScriptSelfName & "?act=editcategory&id=" & reader2.GetInt32(0) & """><img src=""img/tickets/edit.gif"" border=0 alt=""Edit""></a>"
                                 tree = tree & "<a href=""" & ScriptSelfName & "?act=deletecategory&id=" & reader2.GetInt32(0) & """><img src=""img/tickets/delete.gif"" border=0 alt=""Delete""></a>"
@@ -568,7 +570,7 @@ Public Class PrileVioAdmClass
                                                     tree = tree & "<a href=""" & ScriptSelfName & "?act=editcategory&ID=" & reader3.GetInt32(0) & """><IMG src=""img/tickets/bluedoc.gif"" onMouseOver=(this.src=""" & "img/tickets/reddoc.gif" & """) onMouseOut=(this.src=""" & "img/tickets/bluedoc.gif" & """) border=0></A>"
                                                 End If
 
-                                                tree = tree & "<td valign=bottom nowrap>&nbsp;<a href=""" & ScriptSelfName & "?act=editcategory&id=" & reader3.GetInt32(0) & """>" & reader3.GetString(1) & "</a> &middot; &nbsp;&nbsp;&nbsp;&nbsp;"
+                                                tree = tree & "<td valign=bottom nowrap>&nbsp;<a href=""" & ScriptSelfName & "?act=editcategory&id=" & reader3.GetInt32(0) & """>" & Server.HtmlEncode(reader3.GetString(1)) & "</a> &middot; &nbsp;&nbsp;&nbsp;&nbsp;"
 
                                                 tree = tree & "<a href=""" & ScriptSelfName & "?act=editcategory&id=" & reader3.GetInt32(0) & """><img src=""img/tickets/edit.gif"" border=0 alt=""Edit""></a>"
                                                 tree = tree & "<a href=""" & ScriptSelfName & "?act=deletecategory&id=" & reader3.GetInt32(0) & """><img src=""img/tickets/delete.gif"" border=0 alt=""Delete""></a>"
@@ -630,7 +632,7 @@ Public Class PrileVioAdmClass
                                                                     tree = tree & "<a href=""" & ScriptSelfName & "?act=editcategory&ID=" & reader4.GetInt32(0) & """><IMG src=""img/tickets/bluedoc.gif"" onMouseOver=(this.src=""" & "img/tickets/reddoc.gif" & """) onMouseOut=(this.src=""" & "img/tickets/bluedoc.gif" & """) border=0></A>"
                                                                 End If
 
-                                                                tree = tree & "<td valign=bottom nowrap>&nbsp;<a href=""" & ScriptSelfName & "?act=editcategory&id=" & reader4.GetInt32(0) & """>" & reader4.GetString(1) & "</a> &middot; &nbsp;&nbsp;&nbsp;&nbsp;"
+                                                                tree = tree & "<td valign=bottom nowrap>&nbsp;<a href=""" & ScriptSelfName & "?act=editcategory&id=" & reader4.GetInt32(0) & """>" & Server.HtmlEncode(reader4.GetString(1)) & "</a> &middot; &nbsp;&nbsp;&nbsp;&nbsp;"
 
                                                                 tree = tree & "<a href=""" & ScriptSelfName & "?act=editcategory&id=" & reader4.GetInt32(0) & """><img src=""img/tickets/edit.gif"" border=0 alt=""Edit""></a>"
                                                                 tree = tree & "<a href=""" & ScriptSelfName & "?act=deletecategory&id=" & reader4.GetInt32(0) & """><img src=""img/tickets/delete.gif"" border=0 alt=""Delete""></a>"
@@ -882,9 +884,9 @@ Public Class PrileVioAdmClass
         Do While reader1.Read()
             Response.Write("<tr bgcolor=#FFFFFF valign=top><td ><nobr><a href=""?act=editprior&id=" & reader1.GetInt32(0) & """>" & _
             "<img src=img/ico_articleedit.gif width=16 height=16 border=0 alt=edit align=left valign=middle><a>" & reader1.GetInt32(0) & "</td><td width=2> </td><td>" & _
-            reader1.GetString(1) & "</td><td width=2> </td><td>" & _
-            reader1.GetString(2) & "</td><td width=2> </td><td>" & _
-            reader1.GetString(3) & "</td>")
+            Server.HtmlEncode(Server.HtmlDecode(reader1.GetString(1))) & "</td><td width=2> </td><td>" & _
+            Server.HtmlEncode(Server.HtmlDecode(reader1.GetString(2))) & "</td><td width=2> </td><td>" & _
+            Server.HtmlEncode(Server.HtmlDecode(reader1.GetString(3))) & "</td>")
             Response.Write("<td width=2> </td><td nowrap width=5%>&nbsp; </td><td width=2> </td></tr>")
         Loop
 
@@ -1010,12 +1012,12 @@ Public Class PrileVioAdmClass
         Response.Write("		<table width=""100%"" border=0 cellspacing=0 cellpadding=3>")
 
         Response.Write("			<tr><td width=100%>" & " Prior Code (shot name)" & "</td></tr>")
-        Response.Write("			<tr><td width=100%><input value=""" & priorname & """ type=""text"" id=""priorname"" name=""priorname"" style=""width: 100%"" maxlength=250></td></tr>")
+        Response.Write("			<tr><td width=100%><input value=""" & Server.HtmlEncode(Server.HtmlDecode(priorname)) & """ type=""text"" id=""priorname"" name=""priorname"" style=""width: 100%"" maxlength=250></td></tr>")
         Response.Write("			<tr><td width=100%>" & " Description" & "</td></tr>")
-        Response.Write("			<tr><td width=100%><input value=""" & priordescription & """ type=""text"" id=""priordescription"" name=""priordescription"" style=""width: 100%"" maxlength=250></td></tr>")
+        Response.Write("			<tr><td width=100%><input value=""" & Server.HtmlEncode(Server.HtmlDecode(priordescription)) & """ type=""text"" id=""priordescription"" name=""priordescription"" style=""width: 100%"" maxlength=250></td></tr>")
 
         Response.Write("			<tr><td width=100%>" & " Color" & "</td></tr>")
-        Response.Write("			<tr><td width=100%><input value=""" & priorcolor & """ type=""text"" id=""priorcolor"" name=""priorcolor"" style=""width: 100%"" maxlength=250></td></tr>")
+        Response.Write("			<tr><td width=100%><input value=""" & Server.HtmlEncode(Server.HtmlDecode(priorcolor)) & """ type=""text"" id=""priorcolor"" name=""priorcolor"" style=""width: 100%"" maxlength=250></td></tr>")
         Response.Write("		</table>")
         Response.Write("	</td></tr>")
         Response.Write("	</table>	<td background=""img/f_right_bg.gif""><img src=""img/pix.gif"" width=6 height=1 border=0></td>")

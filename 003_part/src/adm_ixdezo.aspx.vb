@@ -166,7 +166,7 @@ Public Class IXDEZOMainAdmClass
               "<td><img src=img/pix.gif width=5 height=14 border=0></td>" & _
               "<td><img src=img/ico_forum.gif width=19 height=19 border=0></td>" & _
               "<td><a href=""?act=mainmenu&tabset=" & CStr(TabSetNumber) & "&subtabset=" & CStr(SubTabSetNumber) & """" & _
-                    " onclick=" & """parent.left.location='?act=" & TypeLeftWindow & "&tabset=" & CStr(TabSetNumber) & "&subtabset=" & CStr(SubTabSetNumber) & "';parent.right.location='?act=" & TypeRightWindow & "&tabset=" & CStr(TabSetNumber) & "&subtabset=" & CStr(SubTabSetNumber) & "';" & """" & _
+                    " onclick=" & """parent.left.location='?act=" & TypeLeftWindow & "&tabset=" & CStr(TabSetNumber) & "&subtabset=" & CStr(SubTabSetNumber) & "';parent.right.location='" & TypeRightWindow & "&tabset=" & CStr(TabSetNumber) & "&subtabset=" & CStr(SubTabSetNumber) & "';" & """" & _
                     "><font color=white style='text-decoration: none'>" & ButtonLabel & "</a></td>" & _
               "<td><img src=img/pix.gif width=10 height=14 border=0></td>" & _
              "</tr>" & _
@@ -186,14 +186,13 @@ Public Class IXDEZOMainAdmClass
     ' output a button WITHOUT the raised border to the main menu.
     Public Sub DisplaySubTabButtonDown(ByVal ButtonLabel As String, ByVal TabSetNumber As Integer, ByVal SubTabSetNumber As Integer, ByVal TypeLeftWindow As String, ByVal TypeRightWindow As String)
         ' Appends the pressed subtab as just an icon and a link, with no bevel table. Its link
-        ' works like the raised one, except that the right-frame URL carries only the act, without
-        ' tabset and subtabset.
+        ' works like the raised one, except that the right-frame URL carries no tabset and subtabset.
         SubTabSetMainMenu = SubTabSetMainMenu & _
          "<td>" & _
            "<img src=img/ico_forum.gif width=19 height=19 border=0/>" & _
           "</td><td>" & _
           "<a href=""?act=mainmenu&tabset=" & CStr(TabSetNumber) & "&subtabset=" & CStr(SubTabSetNumber) & """" & _
-             " onclick=" & """parent.left.location='?act=" & TypeLeftWindow & "&tabset=" & CStr(TabSetNumber) & "&subtabset=" & CStr(SubTabSetNumber) & "';parent.right.location='?act=" & TypeRightWindow & "';" & _
+             " onclick=" & """parent.left.location='?act=" & TypeLeftWindow & "&tabset=" & CStr(TabSetNumber) & "&subtabset=" & CStr(SubTabSetNumber) & "';parent.right.location='" & TypeRightWindow & "';" & _
                   """><font color=white style='text-decoration: none'>" & ButtonLabel & "</a>" & _
          "</td>"
 
@@ -293,61 +292,61 @@ Public Class IXDEZOMainAdmClass
             ' one is pressed. The numbers and acts passed must match the checks in Page_Load, or
             ' the left frame comes back empty.
             If (SubTabSet = 0) Then
-                DisplaySubTabButtonDown("Employees", 0, 0, "menuusers", "listusers")
+                DisplaySubTabButtonDown("Employees", 0, 0, "menuusers", ScriptEmployeesName & "?act=listusers")
                 DisplaySubTabSpacer()
-                DisplaySubTabButtonUp("Mail groups", 0, 1, "menumailgroups", "listmailgroups")
+                DisplaySubTabButtonUp("Mail groups", 0, 1, "menumailgroups", ScriptMailGroupsName & "?act=listmailgroups")
                 DisplaySubTabSpacer()
-                DisplaySubTabButtonUp("Booking", 0, 2, "menubooking", "listbooking")
+                DisplaySubTabButtonUp("Booking", 0, 2, "menubooking", ScriptBookingName & "?act=listresourcesgroups")
                 DisplaySubTabSpacer()
-                DisplaySubTabButtonUp("Tickets", 0, 3, "menutickets", "listtickets")
+                DisplaySubTabButtonUp("Tickets", 0, 3, "menutickets", ScriptTicketsName & "?act=listcategories")
                 DisplaySubTabSpacer()
-                DisplaySubTabButtonUp("News", 0, 4, "menunews", "listnews")
+                DisplaySubTabButtonUp("News", 0, 4, "menunews", ScriptNewsName & "?act=listnews")
             ElseIf (SubTabSet = 1) Then
-                DisplaySubTabButtonUp("Employees", 0, 0, "menuusers", "listusers")
+                DisplaySubTabButtonUp("Employees", 0, 0, "menuusers", ScriptEmployeesName & "?act=listusers")
                 DisplaySubTabSpacer()
-                DisplaySubTabButtonDown("Mail groups", 0, 1, "menumailgroups", "listmailgroups")
+                DisplaySubTabButtonDown("Mail groups", 0, 1, "menumailgroups", ScriptMailGroupsName & "?act=listmailgroups")
                 DisplaySubTabSpacer()
-                DisplaySubTabButtonUp("Booking", 0, 2, "menubooking", "listbooking")
+                DisplaySubTabButtonUp("Booking", 0, 2, "menubooking", ScriptBookingName & "?act=listresourcesgroups")
                 DisplaySubTabSpacer()
-                DisplaySubTabButtonUp("Tickets", 0, 3, "menutickets", "listtickets")
+                DisplaySubTabButtonUp("Tickets", 0, 3, "menutickets", ScriptTicketsName & "?act=listcategories")
                 DisplaySubTabSpacer()
-                DisplaySubTabButtonUp("News", 0, 4, "menunews", "listnews")
+                DisplaySubTabButtonUp("News", 0, 4, "menunews", ScriptNewsName & "?act=listnews")
             ElseIf (SubTabSet = 2) Then
-                DisplaySubTabButtonUp("Employees", 0, 0, "menuusers", "listusers")
+                DisplaySubTabButtonUp("Employees", 0, 0, "menuusers", ScriptEmployeesName & "?act=listusers")
                 DisplaySubTabSpacer()
-                DisplaySubTabButtonUp("Mail groups", 0, 1, "menumailgroups", "listmailgroups")
+                DisplaySubTabButtonUp("Mail groups", 0, 1, "menumailgroups", ScriptMailGroupsName & "?act=listmailgroups")
                 DisplaySubTabSpacer()
-                DisplaySubTabButtonDown("Booking", 0, 2, "menubooking", "listbooking")
+                DisplaySubTabButtonDown("Booking", 0, 2, "menubooking", ScriptBookingName & "?act=listresourcesgroups")
                 DisplaySubTabSpacer()
-                DisplaySubTabButtonUp("Tickets", 0, 3, "menutickets", "listtickets")
+                DisplaySubTabButtonUp("Tickets", 0, 3, "menutickets", ScriptTicketsName & "?act=listcategories")
                 DisplaySubTabSpacer()
-                DisplaySubTabButtonUp("News", 0, 4, "menunews", "listnews")
+                DisplaySubTabButtonUp("News", 0, 4, "menunews", ScriptNewsName & "?act=listnews")
             ElseIf (SubTabSet = 3) Then
-                DisplaySubTabButtonUp("Employees", 0, 0, "menuusers", "listusers")
+                DisplaySubTabButtonUp("Employees", 0, 0, "menuusers", ScriptEmployeesName & "?act=listusers")
                 DisplaySubTabSpacer()
-                DisplaySubTabButtonUp("Mail groups", 0, 1, "menumailgroups", "listmailgroups")
+                DisplaySubTabButtonUp("Mail groups", 0, 1, "menumailgroups", ScriptMailGroupsName & "?act=listmailgroups")
                 DisplaySubTabSpacer()
-                DisplaySubTabButtonUp("Booking", 0, 2, "menubooking", "listbooking")
+                DisplaySubTabButtonUp("Booking", 0, 2, "menubooking", ScriptBookingName & "?act=listresourcesgroups")
                 DisplaySubTabSpacer()
-                DisplaySubTabButtonDown("Tickets", 0, 3, "menutickets", "listtickets")
+                DisplaySubTabButtonDown("Tickets", 0, 3, "menutickets", ScriptTicketsName & "?act=listcategories")
                 DisplaySubTabSpacer()
-                DisplaySubTabButtonUp("News", 0, 4, "menunews", "listnews")
+                DisplaySubTabButtonUp("News", 0, 4, "menunews", ScriptNewsName & "?act=listnews")
             ElseIf (SubTabSet = 4) Then
-                DisplaySubTabButtonUp("Employees", 0, 0, "menuusers", "listusers")
+                DisplaySubTabButtonUp("Employees", 0, 0, "menuusers", ScriptEmployeesName & "?act=listusers")
                 DisplaySubTabSpacer()
-                DisplaySubTabButtonUp("Mail groups", 0, 1, "menumailgroups", "listmailgroups")
+                DisplaySubTabButtonUp("Mail groups", 0, 1, "menumailgroups", ScriptMailGroupsName & "?act=listmailgroups")
                 DisplaySubTabSpacer()
-                DisplaySubTabButtonUp("Booking", 0, 2, "menubooking", "listbooking")
+                DisplaySubTabButtonUp("Booking", 0, 2, "menubooking", ScriptBookingName & "?act=listresourcesgroups")
                 DisplaySubTabSpacer()
-                DisplaySubTabButtonUp("Tickets", 0, 3, "menutickets", "listtickets")
+                DisplaySubTabButtonUp("Tickets", 0, 3, "menutickets", ScriptTicketsName & "?act=listcategories")
                 DisplaySubTabSpacer()
-                DisplaySubTabButtonDown("News", 0, 4, "menunews", "listnews")
+                DisplaySubTabButtonDown("News", 0, 4, "menunews", ScriptNewsName & "?act=listnews")
             End If
         Else
             ' Draws the inactive General tab. Clicking it reloads this frame at tab 0, subtab 0
             ' and resets both side frames to the employees views. The left URL has no tabset or
             ' subtabset; they default to 0 and satisfy the menuusers check.
-            TabSetMainMenu &= "<td style='cursor: hand' onclick=""location='?act=mainmenu&tabset=0&subtabset=0';parent.left.location='?act=menuusers';parent.right.location='?act=listusers';"" align=center background=img/tab_structure.gif width=107 height=73 border=0><div class=menu>General</div></td>"
+            TabSetMainMenu &= "<td style='cursor: hand' onclick=""location='?act=mainmenu&tabset=0&subtabset=0';parent.left.location='?act=menuusers';parent.right.location='" & ScriptEmployeesName & "?act=listusers';"" align=center background=img/tab_structure.gif width=107 height=73 border=0><div class=menu>General</div></td>"
         End If
 
         If (TabSet > 1) Then
@@ -360,18 +359,18 @@ Public Class IXDEZOMainAdmClass
             ' Only subtabs 0 and 1 exist under this tab; any other value leaves the subtab row
             ' empty.
             If (SubTabSet = 0) Then
-                DisplaySubTabButtonDown("Settings", 1, 0, "menuconfigs", "listconfigs")
+                DisplaySubTabButtonDown("Settings", 1, 0, "menuconfigs", ScriptConfigsName & "?act=listconfigsemployees")
                 DisplaySubTabSpacer()
-                DisplaySubTabButtonUp("Main menu", 1, 1, "menuconfigmenu", "listmenu")
+                DisplaySubTabButtonUp("Main menu", 1, 1, "menuconfigmenu", ScriptConfigMenuName & "?act=listmenu")
             ElseIf (SubTabSet = 1) Then
-                DisplaySubTabButtonUp("Settings", 1, 0, "menuconfigs", "listconfigs")
+                DisplaySubTabButtonUp("Settings", 1, 0, "menuconfigs", ScriptConfigsName & "?act=listconfigsemployees")
                 DisplaySubTabSpacer()
-                DisplaySubTabButtonDown("Main menu", 1, 1, "menuconfigmenu", "listmenu")
+                DisplaySubTabButtonDown("Main menu", 1, 1, "menuconfigmenu", ScriptConfigMenuName & "?act=listmenu")
             End If
         Else
             ' Draws the inactive Settings tab, which jumps to tab 1, subtab 0 and passes that pair
             ' to both side frames, matching the menuconfigs check.
-            TabSetMainMenu &= "<td style='cursor: hand' onclick=""location='?act=mainmenu&tabset=1&subtabset=0';parent.left.location='?act=menuconfigs&tabset=1&subtabset=0';parent.right.location='?act=listconfigs&tabset=1&subtabset=0';"" align=center background=img/tab_interactive.gif width=107 height=73 border=0><div class=menu>Settings</div></td>"
+            TabSetMainMenu &= "<td style='cursor: hand' onclick=""location='?act=mainmenu&tabset=1&subtabset=0';parent.left.location='?act=menuconfigs&tabset=1&subtabset=0';parent.right.location='" & ScriptConfigsName & "?act=listconfigsemployees';"" align=center background=img/tab_interactive.gif width=107 height=73 border=0><div class=menu>Settings</div></td>"
         End If
 
         ' The tabs were only collected until now. Writing them here places them inside the open
@@ -425,9 +424,9 @@ Public Class IXDEZOMainAdmClass
 
     ''' <summary>
     ''' Builds a 123 px top row for the tab bar, and below it a 240 px left column with the rest
-    ''' given to the right frame. All three sources are relative query strings, so each frame
-    ''' requests this page again. The left frame starts with act=menuusers, whose missing tab values
-    ''' default to 0 and pass the check. The frame names left and right are what the buttons'
+    ''' given to the right frame. The top and left sources are relative query strings, so those
+    ''' frames request this page again; the right frame opens the employees page's list. The left
+    ''' frame starts with act=menuusers, whose missing tab values default to 0 and pass the check. The frame names left and right are what the buttons'
     ''' parent.left and parent.right scripts address.
     ''' </summary>
     Public Sub DisplayFrameSetForMainWindow()
@@ -437,7 +436,7 @@ Public Class IXDEZOMainAdmClass
         Response.Write("  <FRAME NAME=""navigator"" SRC=""?act=mainmenu"" MARGINWIDTH=""0"" MARGINHEIGHT=""0"" FRAMEBORDER=""no"" FRAMESPACING=""0"" SCROLLING=""no"" RESIZABLE=""no"">")
         Response.Write("    <FRAMESET cols=""240,*"" BORDERCOLOR=""#333333"" border=""0"" scroll=no>")
         Response.Write("        <FRAME NAME=""left"" SRC=""?act=menuusers"" MARGINWIDTH=""0"" MARGINHEIGHT=""0"" FRAMEBORDER=""no""  FRAMESPACING=""0"" SCROLLING=""yes"" RESIZABLE=no>")
-        Response.Write("        <FRAME NAME=""right"" SRC=""?act=listusers"" MARGINHEIGHT=0 MARGINWIDTH=0 FRAMESPACING=0 FRAMEBORDER=""yes"">")
+        Response.Write("        <FRAME NAME=""right"" SRC=""" & ScriptEmployeesName & "?act=listusers"" MARGINHEIGHT=0 MARGINWIDTH=0 FRAMESPACING=0 FRAMEBORDER=""yes"">")
         Response.Write("    </FRAMESET>")
         Response.Write("</FRAMESET>")
     End Sub

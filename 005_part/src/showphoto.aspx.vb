@@ -14,7 +14,7 @@ Public Class IXDEZOShowPhotoClass
         myConn1 = ConfigurationSettings.AppSettings("ConnectionString")
         Dim idNeed As Integer
         If Not IsNothing(Request("id")) Then
-            idNeed = Integer.Parse(Request("id"))
+            Integer.TryParse(Request("id"), idNeed)
             If idNeed < 0 Then idNeed = 0
         Else
             idNeed = 0

@@ -209,7 +209,7 @@ Public Class IOSClass
             text &= vbCrLf & "		<td><table id=""Radmenu" & Suffix & "_i" & i & """" & _
             " onmouseout=""Radmenu" & Suffix & ".Out(this);"
 
-            If cut > 0 Then
+            If cut > 0 And Not dr.GetBoolean(6) Then
                 ' Leaving the item starts the delayed hide of its submenu. The submenu's name is
                 ' Radmenu, the suffix, an underscore and the item ID, for example Radmenu172_15
                 ' for ID 15, which is the same id GetMenuItems gives that span.
@@ -225,7 +225,7 @@ Public Class IOSClass
             """ onmouseover=""Radmenu" & Suffix & ".Over(this);"
 
 
-            If cut > 0 Then
+            If cut > 0 And Not dr.GetBoolean(6) Then
                 text &= "Radmenu" & Suffix & ".ShowGroup(this,'Radmenu" & Suffix & "_" & dr.GetInt32(0) & "');"
             End If
 
@@ -350,7 +350,7 @@ Public Class IOSClass
         dr = Cmd.ExecuteReader()
 
         While dr.Read()
-            cut = dr("rmExpDir")
+            cut = dr("rmExpDir").ToString()
         End While
 
         dr.Close()
@@ -432,7 +432,7 @@ Public Class IOSClass
             text &= "			<td><table id=""Radmenu" & Suffix & "_" & ParentID & "_i" & i & """ onmouseout=""Radmenu" & NumMenu & ".Out(this);"
 
 
-            If cut > 0 Then
+            If cut > 0 And Not dr.GetBoolean(6) Then
                 ' The group name matches the span id produced by the recursive call, for example
                 ' Radmenu172_15_40.
                 text &= "Radmenu" & NumMenu & ".HideGroup(this,'Radmenu" & Suffix & "_" & dr.GetInt32(1) & "_" & dr.GetInt32(0) & "');"
@@ -452,7 +452,7 @@ Public Class IOSClass
             """ rmLab=""File"" class=""" & IIf(dr.GetBoolean(6), "MenuItemDisabled", "MenuItem") & _
             """ onmouseover=""Radmenu" & NumMenu & ".Over(this);"
 
-            If cut > 0 Then
+            If cut > 0 And Not dr.GetBoolean(6) Then
                 text &= "Radmenu" & NumMenu & ".ShowGroup(this,'Radmenu" & Suffix & "_" & dr.GetInt32(1) & "_" & dr.GetInt32(0) & "');"
             End If
 

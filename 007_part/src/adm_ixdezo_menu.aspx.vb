@@ -185,7 +185,7 @@ Public Class IXDEZOMenuAdmClass
                             'selfinalize values
                             If Not reader2.IsDBNull(0) And Not reader2.IsDBNull(1) And Not reader2.IsDBNull(2) Then
 
-                                If reader2.GetInt32(0) <> ID Then
+                                If reader2.GetInt32(0) <> ID And reader1.GetInt32(0) <> ID Then
                                     Response.Write("<option value=""" & reader2.GetInt32(0) & """")
                                     If reader2.GetInt32(0) = intParentIDCurrent Then Response.Write(" selected")
                                     Response.Write(">&nbsp;&nbsp;&nbsp;&nbsp;" & Server.HtmlEncode(reader2.GetString(2)) & "</option>")
@@ -201,7 +201,7 @@ Public Class IXDEZOMenuAdmClass
                                         'selfinalize values
                                         If Not reader3.IsDBNull(0) And Not reader3.IsDBNull(1) And Not reader3.IsDBNull(2) Then
 
-                                            If reader3.GetInt32(0) <> ID Then
+                                            If reader3.GetInt32(0) <> ID And reader2.GetInt32(0) <> ID And reader1.GetInt32(0) <> ID Then
                                                 Response.Write("<option value=""" & reader3.GetInt32(0) & """")
                                                 If reader3.GetInt32(0) = intParentIDCurrent Then Response.Write(" selected")
                                                 Response.Write(">&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;" & Server.HtmlEncode(reader3.GetString(2)) & "</option>")
@@ -217,7 +217,7 @@ Public Class IXDEZOMenuAdmClass
                                                     'selfinalize values
                                                     If Not reader4.IsDBNull(0) And Not reader4.IsDBNull(1) And Not reader4.IsDBNull(2) Then
 
-                                                        If reader4.GetInt32(0) <> ID Then
+                                                        If reader4.GetInt32(0) <> ID And reader3.GetInt32(0) <> ID And reader2.GetInt32(0) <> ID And reader1.GetInt32(0) <> ID Then
                                                             Response.Write("<option value=""" & reader4.GetInt32(0) & """")
                                                             If reader4.GetInt32(0) = intParentIDCurrent Then Response.Write(" selected")
                                                             Response.Write(">&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;" & Server.HtmlEncode(reader4.GetString(2)) & "</option>")
@@ -375,6 +375,8 @@ Public Class IXDEZOMenuAdmClass
                 ReDim Preserve ids(i)
                 ids(i) = currentID
                 i = i + 1
+            Else
+                currentID = 0
             End If
             reader1.Close()
         End While

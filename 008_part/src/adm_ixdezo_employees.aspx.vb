@@ -676,16 +676,32 @@ Public Class IXDEZOEmployeesAdmClass
                 cmd1.ExecuteNonQuery()
             ElseIf TypeSave = "saveediteduser" Then
                 ' An edit reuses the existing photoid. The new image overwrites the same numbered
-                ' file and the tbl_files row with that id is updated, so the employee's photoid
-                ' column is not changed by this path. If no employee row matches, IDFile stays 0.
+                ' file and the tbl_files row with that id is updated. An employee without a photo
+                ' (photoid 0 or empty) first gets a new tbl_files row, linked through photoid.
                 myQuery1 = "SELECT photoid FROM tbl_employers WHERE id=" & ID
                 cmd1 = New OleDbCommand(myQuery1, cn1)
                 reader1 = cmd1.ExecuteReader()
                 If reader1.HasRows = True Then
                     reader1.Read()
-                    IDFile = reader1.GetInt32(0)
+                    If reader1.IsDBNull(0) = False Then IDFile = reader1.GetInt32(0)
                 End If
                 reader1.Close()
+                If IDFile = 0 Then
+                    myQuery1 = "INSERT INTO tbl_files (NameOfFile,Description,SizeOfFile) values ('', '', 0)"
+                    cmd1 = New OleDbCommand(myQuery1, cn1)
+                    cmd1.ExecuteNonQuery()
+                    myQuery1 = "SELECT MAX(id) FROM tbl_files"
+                    cmd1 = New OleDbCommand(myQuery1, cn1)
+                    reader1 = cmd1.ExecuteReader()
+                    reader1.Read()
+                    IDFile = reader1.GetInt32(0)
+                    reader1.Close()
+                    myQuery1 = "UPDATE tbl_employers SET photoid=? WHERE id=?"
+                    cmd1 = New OleDbCommand(myQuery1, cn1)
+                    cmd1.Parameters.Add(New OleDbParameter("@photoid", IDFile))
+                    cmd1.Parameters.Add(New OleDbParameter("@id", ID))
+                    cmd1.ExecuteNonQuery()
+                End If
                 ' Any exception from the delete is discarded so that a missing old file does not
                 ' stop the save. The FileStream below recreates the file in any case.
                 Try
@@ -711,8 +727,8 @@ Public Class IXDEZOEmployeesAdmClass
             Gr.Dispose()
         End If
 
-        ' An edit never touches photoid, since the photo was already handled through the file and
-        ' tbl_files above. An insert stores IDFile, which is 0 when the form came without a photo.
+        ' An edit leaves photoid here, since the photo was already handled through the file,
+        ' tbl_files and photoid above. An insert stores IDFile, which is 0 when the form came without a photo.
         If TypeSave = "saveediteduser" Then
             myQuery1 = "UPDATE tbl_employers SET linemanagerid=" & LMID & _
                 ", lname=?, fname=?, mname=?, statusid=" & IDStatus & _

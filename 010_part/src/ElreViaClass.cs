@@ -245,6 +245,7 @@ public class ElreViaClass : System.Web.UI.Page
             while (reader1.Read())
             {
                 i++;
+                j = 0;   // the connector lines end under the last group's events only
                 ScriptsAll = ScriptsAll + "<tr><td>";
 
                 ScriptsAll = ScriptsAll + "<a onMouseOver=\"this.style.backgroundColor='#E4E9F4';\" onMouseOut=\"this.style.backgroundColor='#FFFFFF';\" " +
@@ -1690,6 +1691,14 @@ public class ElreViaClass : System.Web.UI.Page
             yearto = 0;
         }
 
+        // Without "Till" the hidden end date is not the user's: the booking is for the start day.
+        if (Request["advanced_date"] == null)
+        {
+            dayto = dayfrom;
+            monthto = monthfrom;
+            yearto = yearfrom;
+        }
+
         BookingFromDate = "#" + Convert.ToString(dayfrom) + "-" + MonthNamesShot[monthfrom] + "-" + Convert.ToString(yearfrom) + "#";
         BookingToDate = "#" + Convert.ToString(dayto) + "-" + MonthNamesShot[monthto] + "-" + Convert.ToString(yearto) + "#";
 
@@ -2226,6 +2235,7 @@ public class ElreViaClass : System.Web.UI.Page
 
                         myQuery3 = "SELECT id, eventperson, eventbusydescription FROM tbl_eventsbusy WHERE eventid=" + Convert.ToString(reader1.GetInt32(0)) +
                                    " AND eventintervalid=" + Convert.ToString(reader2.GetInt32(0)) +
+                                   " AND isdeleted=FALSE" +
                                    " AND #" + Convert.ToString(int.Parse(FromDate.ToString("dd"))) + "-" + MonthNamesShot[int.Parse(FromDate.ToString("MM"))] + "-" +
                                    Convert.ToString(int.Parse(FromDate.ToString("yyyy"))) + "# = [eventbusydate]";
 
@@ -2505,6 +2515,7 @@ public class ElreViaClass : System.Web.UI.Page
 
                         myQuery3 = "SELECT id, eventperson, eventbusydescription FROM tbl_eventsbusy WHERE eventid=" + Convert.ToString(reader1.GetInt32(0)) +
                                    " AND eventintervalid=" + Convert.ToString(reader2.GetInt32(0)) +
+                                   " AND isdeleted=FALSE" +
                                    " AND #" + Convert.ToString(int.Parse(FromDate.ToString("dd"))) + "-" + MonthNamesShot[int.Parse(FromDate.ToString("MM"))] + "-" +
                                    Convert.ToString(int.Parse(FromDate.ToString("yyyy"))) + "# = [eventbusydate]";
 

@@ -955,7 +955,7 @@ Public Class ZalleRixClass
         Response.Write("RadTreeView.prototype.SelectNode = function(rtvl01){this.SelectedNode = rtvl01;rtvl01.Selected = true;this.UpdateSelectedState();};" & vbCrLf)
         Response.Write("" & vbCrLf)
         Response.Write("" & vbCrLf)
-        Response.Write("RadTreeView.prototype.GetSelectedNodes = function(){var rtvG5B = new Array();for (var q2G=0; i<this.AllNodes.length; i++){if (this.AllNodes[i].Selected)rtvG5B[rtvG5B.length] = this.AllNodes[i];}return rtvG5B;};" & vbCrLf)
+        Response.Write("RadTreeView.prototype.GetSelectedNodes = function(){var rtvG5B = new Array();for (var i=0; i<this.AllNodes.length; i++){if (this.AllNodes[i].Selected)rtvG5B[rtvG5B.length] = this.AllNodes[i];}return rtvG5B;};" & vbCrLf)
         Response.Write("" & vbCrLf)
         Response.Write("" & vbCrLf)
         Response.Write("RadTreeView.prototype.UnSelectAllNodes = function(rtvl01){for (var i=0; i<this.AllNodes.length;i++){if (this.AllNodes[i].Selected && this.AllNodes[i].Enabled)this.AllNodes[i].UnSelect();}};" & vbCrLf)

@@ -610,7 +610,7 @@ public class PrileVioClass : System.Web.UI.Page
                     Response.Write("<option value=\"" + Convert.ToString(reader1.GetInt32(0)) + "\"");
                     if (reader1.GetInt32(0) == TicketPriorityLevel)
                         Response.Write(" selected");
-                    Response.Write(">" + reader1.GetString(1) + ":" + reader1.GetString(2) + "\r\n");
+                    Response.Write(">" + HttpUtility.HtmlEncode(HttpUtility.HtmlDecode(reader1.GetString(1))) + ":" + HttpUtility.HtmlEncode(HttpUtility.HtmlDecode(reader1.GetString(2))) + "\r\n");
                 }
             }
             Response.Write("</select>\r\n");
@@ -622,7 +622,7 @@ public class PrileVioClass : System.Web.UI.Page
         // категорийное дерево
         Response.Write("<tr><td nowrap valign=top><b>Problem category: </font></b><br>");
         Response.Write("(select from tree)");
-        Response.Write("<td nowrap><input name=\"ticket_category\" id=\"ticket_category\" type=text readonly style=\"width: 100%;\" value='" + CategoryTree + "' >");
+        Response.Write("<td nowrap><input name=\"ticket_category\" id=\"ticket_category\" type=text readonly style=\"width: 100%;\" value='" + HttpUtility.HtmlEncode(CategoryTree) + "' >");
 
         // Напоминание
         Response.Write("<tr><td nowrap> Remind: ");
@@ -713,7 +713,7 @@ public class PrileVioClass : System.Web.UI.Page
             TicketProblem = " ";
         }
         // убираем специальные символы для применения их в html/js скриптах
-        TicketProblem = Strings.Replace(Strings.Replace(Strings.Replace(Strings.Replace(TicketProblem, "'", "&#039;"), "\r\n", ""), "\\", "&#92;"), "\r", "");
+        TicketProblem = Strings.Replace(Strings.Replace(Strings.Replace(Strings.Replace(new Ganss.Xss.HtmlSanitizer().Sanitize(TicketProblem), "'", "&#039;"), "\r\n", ""), "\\", "&#92;"), "\r", "");
         Response.Write("<input type=hidden name=\"ticket_problem\" id=\"ticket_problem\" value=\"\">");
         Response.Write("<script language=\"JavaScript\" src=\"dhtmled.js\"></script>");
         Response.Write("<script LANGUAGE=\"javascript\" FOR=\"document.PageTextComp1\" EVENT=\"ShowContextMenu(document.PageTextComp1)\">");
@@ -791,7 +791,7 @@ public class PrileVioClass : System.Web.UI.Page
                 if ((reader1.IsDBNull(0) == false) & (reader1.IsDBNull(1) == false) & (reader1.IsDBNull(2) == false))
                 {
                     Response.Write("<font color=blue>[" + Convert.ToString(reader1.GetDateTime(1)) + " - " + reader1.GetString(2) + "] -</font>\r\n");
-                    Response.Write(reader1.GetString(0) + "\r\n");
+                    Response.Write(new Ganss.Xss.HtmlSanitizer().Sanitize(reader1.GetString(0)) + "\r\n");
                     Response.Write("------------------------------------------------------------------------------------------<br>\r\n");
                 }
             }
@@ -860,8 +860,8 @@ public class PrileVioClass : System.Web.UI.Page
         Response.Write("<tr><td nowrap ><b>Ticket status: </font></b>&nbsp;");
         Response.Write("<select name=\"ticket_status\" id=\"ticket_status\">");
         Response.Write("<option \"selected\">  open</option>");
-        Response.Write("<option >closed</option>");
-        Response.Write("<option >  postponed</option>");
+        Response.Write("<option " + (TicketState == "closed" ? "selected" : "") + ">closed</option>");
+        Response.Write("<option " + (TicketState == "postponed" ? "selected" : "") + ">  postponed</option>");
         Response.Write("</select>");
         Response.Write("</td>");
 
@@ -956,7 +956,7 @@ public class PrileVioClass : System.Web.UI.Page
                 {
                     CategoryTree += "<a target=\"editTicketFrame\" href=\"?act=" + ActForTickets + "&id=" + Convert.ToString(IDTicketFromTree) + "&categoryid=" + Convert.ToString(reader1.GetInt32(0)) + "\"><IMG src=\"img/tickets/bluedoc.gif\" onMouseOver=(this.src=\"img/tickets/reddoc.gif\") onMouseOut=(this.src=\"img/tickets/bluedoc.gif\") border=0></A>";
                 }
-                CategoryTree += "<td valign=bottom nowrap>&nbsp;<a target=\"editTicketFrame\" href=\"?act=" + ActForTickets + "&id=" + Convert.ToString(IDTicketFromTree) + "&categoryid=" + Convert.ToString(reader1.GetInt32(0)) + "\">" + reader1.GetString(1) + "</a></tr></table>";
+                CategoryTree += "<td valign=bottom nowrap>&nbsp;<a target=\"editTicketFrame\" href=\"?act=" + ActForTickets + "&id=" + Convert.ToString(IDTicketFromTree) + "&categoryid=" + Convert.ToString(reader1.GetInt32(0)) + "\">" + HttpUtility.HtmlEncode(reader1.GetString(1)) + "</a></tr></table>";
 
                 if ((Information.UBound(ids, 1) >= 1) && (reader1.GetInt32(0) == ids[Information.UBound(ids, 1) - 1]))
                 {
@@ -999,7 +999,7 @@ public class PrileVioClass : System.Web.UI.Page
                             {
                                 CategoryTree += "<a target=\"editTicketFrame\" href=\"?act=" + ActForTickets + "&id=" + Convert.ToString(IDTicketFromTree) + "&categoryid=" + Convert.ToString(reader2.GetInt32(0)) + "\"><IMG src=\"img/tickets/bluedoc.gif\" onMouseOver=(this.src=\"img/tickets/reddoc.gif\") onMouseOut=(this.src=\"img/tickets/bluedoc.gif\") border=0></A>";
                             }
-                            CategoryTree += "<td valign=bottom nowrap>&nbsp;<a target=\"editTicketFrame\" href=\"?act=" + ActForTickets + "&id=" + Convert.ToString(IDTicketFromTree) + "&categoryid=" + Convert.ToString(reader2.GetInt32(0)) + "\">" + reader2.GetString(1) + "</a></tr></table>";
+                            CategoryTree += "<td valign=bottom nowrap>&nbsp;<a target=\"editTicketFrame\" href=\"?act=" + ActForTickets + "&id=" + Convert.ToString(IDTicketFromTree) + "&categoryid=" + Convert.ToString(reader2.GetInt32(0)) + "\">" + HttpUtility.HtmlEncode(reader2.GetString(1)) + "</a></tr></table>";
 
                             if ((Information.UBound(ids, 1) >= 2) && (reader2.GetInt32(0) == ids[Information.UBound(ids, 1) - 2]))
                             {
@@ -1046,7 +1046,7 @@ public class PrileVioClass : System.Web.UI.Page
                                         {
                                             CategoryTree += "<a target=\"editTicketFrame\" href=\"?act=" + ActForTickets + "&id=" + Convert.ToString(IDTicketFromTree) + "&categoryid=" + Convert.ToString(reader3.GetInt32(0)) + "\"><IMG src=\"img/tickets/bluedoc.gif\" onMouseOver=(this.src=\"img/tickets/reddoc.gif\") onMouseOut=(this.src=\"img/tickets/bluedoc.gif\") border=0></A>";
                                         }
-                                        CategoryTree += "<td valign=bottom nowrap>&nbsp;<a target=\"editTicketFrame\" href=\"?act=" + ActForTickets + "&id=" + Convert.ToString(IDTicketFromTree) + "&categoryid=" + Convert.ToString(reader3.GetInt32(0)) + "\">" + reader3.GetString(1) + "</a></tr></table>";
+                                        CategoryTree += "<td valign=bottom nowrap>&nbsp;<a target=\"editTicketFrame\" href=\"?act=" + ActForTickets + "&id=" + Convert.ToString(IDTicketFromTree) + "&categoryid=" + Convert.ToString(reader3.GetInt32(0)) + "\">" + HttpUtility.HtmlEncode(reader3.GetString(1)) + "</a></tr></table>";
 
                                         if ((Information.UBound(ids, 1) >= 3) && (reader3.GetInt32(0) == ids[Information.UBound(ids, 1) - 3]))
                                         {
@@ -1096,7 +1096,7 @@ public class PrileVioClass : System.Web.UI.Page
                                                     {
                                                         CategoryTree += "<a target=\"editTicketFrame\" href=\"?act=" + ActForTickets + "&id=" + Convert.ToString(IDTicketFromTree) + "&categoryid=" + Convert.ToString(reader4.GetInt32(0)) + "\"><IMG src=\"img/tickets/bluedoc.gif\" onMouseOver=(this.src=\"img/tickets/reddoc.gif\") onMouseOut=(this.src=\"img/tickets/bluedoc.gif\") border=0></A>";
                                                     }
-                                                    CategoryTree += "<td valign=bottom nowrap>&nbsp;<a target=\"editTicketFrame\" href=\"?act=" + ActForTickets + "&id=" + Convert.ToString(IDTicketFromTree) + "&categoryid=" + Convert.ToString(reader4.GetInt32(0)) + "\">" + reader4.GetString(1) + "</a></tr></table>";
+                                                    CategoryTree += "<td valign=bottom nowrap>&nbsp;<a target=\"editTicketFrame\" href=\"?act=" + ActForTickets + "&id=" + Convert.ToString(IDTicketFromTree) + "&categoryid=" + Convert.ToString(reader4.GetInt32(0)) + "\">" + HttpUtility.HtmlEncode(reader4.GetString(1)) + "</a></tr></table>";
                                                 }
                                             }
                                             reader4.Close();
@@ -1160,12 +1160,12 @@ public class PrileVioClass : System.Web.UI.Page
                     Response.Write("<tr>");
                     Response.Write("<td><a href=\"?act=editticket&id=" + Convert.ToString(reader1.GetInt32(0)) + "\">" + Convert.ToString(reader1.GetInt32(0)) + "</a></td>");
                     Response.Write("<td>" + Convert.ToString(reader1.GetInt32(10)) + "</td>");
-                    Response.Write("<td>" + reader1.GetString(9) + "</td>");
-                    Response.Write("<td>" + reader1.GetString(8) + "</td>");
-                    Response.Write("<td>" + reader1.GetString(7) + "</td>");
+                    Response.Write("<td>" + HttpUtility.HtmlEncode(reader1.GetString(9)) + "</td>");
+                    Response.Write("<td>" + HttpUtility.HtmlEncode(reader1.GetString(8)) + "</td>");
+                    Response.Write("<td>" + HttpUtility.HtmlEncode(reader1.GetString(7)) + "</td>");
                     Response.Write("<td>" + Convert.ToString(reader1.GetDateTime(4)) + "</td>");
                     Response.Write("<td>" + Convert.ToString(reader1.GetDateTime(6)) + "</td>");
-                    Response.Write("<td>" + reader1.GetString(1) + "</td>");
+                    Response.Write("<td>" + HttpUtility.HtmlEncode(reader1.GetString(1)) + "</td>");
                     Response.Write("</tr>");
                     FilterTickets = true;
                 }

@@ -728,7 +728,8 @@ Public Class IXDEZOEmployeesAdmClass
         End If
 
         ' An edit leaves photoid here, since the photo was already handled through the file,
-        ' tbl_files and photoid above. An insert stores IDFile, which is 0 when the form came without a photo.
+        ' tbl_files and photoid above. An insert stores IDFile, which is 0 when the form came
+        ' without a photo.
         If TypeSave = "saveediteduser" Then
             myQuery1 = "UPDATE tbl_employers SET linemanagerid=" & LMID & _
                 ", lname=?, fname=?, mname=?, statusid=" & IDStatus & _

@@ -66,7 +66,7 @@ public class ElreViaClass : System.Web.UI.Page
 
         if (Request["act"] != null)
         {
-            Action = Request["act"].ToString();
+            Action = Request["act"];
         }
         else
         {
@@ -88,7 +88,7 @@ public class ElreViaClass : System.Web.UI.Page
 
         if (Request["redirect"] != null)
         {
-            Redirect = Request["redirect"].ToString();
+            Redirect = Request["redirect"];
         }
 
         if (String.Compare(Action, "viewresourcegroup") == 0)
@@ -396,7 +396,7 @@ public class ElreViaClass : System.Web.UI.Page
     public void DisplayResourceGroup(int ID)
     {
         int HourHeight;
-        int iii = 0;
+        int FirstHour = 0;
         int i;
 
         int ReservationDay = 0;
@@ -407,13 +407,13 @@ public class ElreViaClass : System.Web.UI.Page
         int BookingMonth = 0;
         int BookingYear = 0;
 
-        int workspace_hour = 0;
-        int workspace_minute = 0;
-        int maxhour = 0;
-        int maxminute = 0;
+        int WorkHourTo = 0;
+        int WorkMinuteTo = 0;
+        int WorkHourFrom = 0;
+        int WorkMinuteFrom = 0;
 
-        int cPeriodDayFrom = 0;
-        int cPeriodMonthFrom = 0;
+        int FreeHourFrom = 0;
+        int FreeMinuteFrom = 0;
 
         ReservationDay = int.Parse(DateTime.Today.ToString("dd"));
         ReservationMonth = int.Parse(DateTime.Today.ToString("MM"));
@@ -545,19 +545,19 @@ public class ElreViaClass : System.Web.UI.Page
             reader1.Read();
             if (!reader1.IsDBNull(0))
             {
-                maxhour = reader1.GetInt32(0);
+                WorkHourFrom = reader1.GetInt32(0);
             }
             if (!reader1.IsDBNull(1))
             {
-                maxminute = reader1.GetInt32(1);
+                WorkMinuteFrom = reader1.GetInt32(1);
             }
             if (!reader1.IsDBNull(2))
             {
-                workspace_hour = reader1.GetInt32(2);
+                WorkHourTo = reader1.GetInt32(2);
             }
             if (!reader1.IsDBNull(3))
             {
-                workspace_minute = reader1.GetInt32(3);
+                WorkMinuteTo = reader1.GetInt32(3);
             }
 
             Response.Write("<table border=0 cellspacing=0 cellpadding=0>\r\n");
@@ -567,10 +567,10 @@ public class ElreViaClass : System.Web.UI.Page
 
             Response.Write("<td nowrap align=right><b>Resource\\Time</b></td>\r\n");
 
-            iii = reader1.GetInt32(0);
+            FirstHour = reader1.GetInt32(0);
             if (reader1.GetInt32(1) > 0)
             {
-                iii = iii + 1;
+                FirstHour = FirstHour + 1;
 
                 colspan = colspan + 1;
 
@@ -579,7 +579,7 @@ public class ElreViaClass : System.Web.UI.Page
                 Response.Write("</td>\r\n");
             }
 
-            for (i = iii; i <= reader1.GetInt32(2); i++)
+            for (i = FirstHour; i <= reader1.GetInt32(2); i++)
             {
                 colspan = colspan + 1;
                 Response.Write("<td align=center>");
@@ -614,27 +614,27 @@ public class ElreViaClass : System.Web.UI.Page
                                "    <td width=1><img src=\"img/booking/1x1transp.gif\" height=1 width=" + Convert.ToString(HourHeight / 2d) + "></td>\r\n" +
                                "    <td>\r\n");
 
-                if (maxminute > 0)
+                if (WorkMinuteFrom > 0)
                 {
-                    Response.Write("<img src=\"img/booking/violbuttk.gif\" height=1 width=" + Convert.ToString(HourHeight - HourHeight / 60d * maxminute) + ">");
+                    Response.Write("<img src=\"img/booking/violbuttk.gif\" height=1 width=" + Convert.ToString(HourHeight - HourHeight / 60d * WorkMinuteFrom) + ">");
                 }
 
-                for (i = iii; i <= (workspace_hour - 1); i++)
+                for (i = FirstHour; i <= (WorkHourTo - 1); i++)
                 {
                     Response.Write("<img src=\"img/booking/violbuttk.gif\" height=" + Convert.ToString(h / 3d) + " width=1>");
                     Response.Write("<img src=\"img/booking/violbuttk.gif\" height=1 width=" + Convert.ToString((HourHeight - 1)) + ">");
                 }
                 Response.Write("<img src=img/booking/violbuttk.gif height=" + Convert.ToString(h / 3d) + " width=1>");
 
-                if (workspace_minute > 0)
+                if (WorkMinuteTo > 0)
                 {
-                    Response.Write("<img src=\"img/booking/violbuttk.gif\" height=1 width=" + Convert.ToString(HourHeight - HourHeight / 60d * workspace_minute) + ">");
+                    Response.Write("<img src=\"img/booking/violbuttk.gif\" height=1 width=" + Convert.ToString(HourHeight - HourHeight / 60d * WorkMinuteTo) + ">");
                 }
 
                 Response.Write("<br>\r\n");
 
-                cPeriodDayFrom = maxhour;
-                cPeriodMonthFrom = maxminute;
+                FreeHourFrom = WorkHourFrom;
+                FreeMinuteFrom = WorkMinuteFrom;
 
                 myQuery2 = "SELECT id, resourcebusyhourstart, resourcebusyminutestart, resourcebusyhourend, resourcebusyminuteend, resourcebusyname, resourcebusyperson FROM tbl_resourcesbusy " +
                            "WHERE resourceid=" + Convert.ToString(reader1.GetInt32(0)) + " AND (#" + Convert.ToString(ReservationDay) + "-" + MonthNamesShot[ReservationMonth] + "-" +
@@ -648,12 +648,12 @@ public class ElreViaClass : System.Web.UI.Page
                 {
                     while (reader2.Read())
                     {
-                        if ((reader2.GetInt32(1) * 60 + reader2.GetInt32(2)) > (cPeriodDayFrom * 60 + cPeriodMonthFrom))
+                        if ((reader2.GetInt32(1) * 60 + reader2.GetInt32(2)) > (FreeHourFrom * 60 + FreeMinuteFrom))
                         {
-                            Response.Write("<img src=\"img/booking/greenbuttk.gif\" alt=\"Free " + Convert.ToString(cPeriodDayFrom) +
-                                           "." + Convert.ToString(cPeriodMonthFrom) + "-" + Convert.ToString(reader2.GetInt32(1)) +
+                            Response.Write("<img src=\"img/booking/greenbuttk.gif\" alt=\"Free " + Convert.ToString(FreeHourFrom) +
+                                           "." + Convert.ToString(FreeMinuteFrom) + "-" + Convert.ToString(reader2.GetInt32(1)) +
                                            "." + Convert.ToString(reader2.GetInt32(2)) + "\" height=\"" + Convert.ToString(h) +
-                                           "\" width=\"" + Convert.ToString((HourHeight * ((reader2.GetInt32(1) - cPeriodDayFrom) * 60 + reader2.GetInt32(2) - cPeriodMonthFrom)) / 60d) + "\">");
+                                           "\" width=\"" + Convert.ToString((HourHeight * ((reader2.GetInt32(1) - FreeHourFrom) * 60 + reader2.GetInt32(2) - FreeMinuteFrom)) / 60d) + "\">");
                         }
 
                         if (reader2.GetInt32(2) < 10)
@@ -701,24 +701,24 @@ public class ElreViaClass : System.Web.UI.Page
                                        "\" height=\"" + Convert.ToString(h) + "\" width=\"" + Convert.ToString(decimal.Round(new decimal(HourHeight * ((reader2.GetInt32(3) - reader2.GetInt32(1)) * 60 + reader2.GetInt32(4) - reader2.GetInt32(2) - 1) / 60d), 0)) +
                                        "\"></a>");
 
-                        cPeriodDayFrom = reader2.GetInt32(3);
-                        cPeriodMonthFrom = reader2.GetInt32(4);
+                        FreeHourFrom = reader2.GetInt32(3);
+                        FreeMinuteFrom = reader2.GetInt32(4);
                     }
 
-                    if ((cPeriodDayFrom * 60 + cPeriodMonthFrom) < (workspace_hour * 60 + workspace_minute))
+                    if ((FreeHourFrom * 60 + FreeMinuteFrom) < (WorkHourTo * 60 + WorkMinuteTo))
                     {
-                        Response.Write("<img src=\"img/booking/greenbuttk.gif\" alt=\"Free " + Convert.ToString(cPeriodDayFrom) +
-                                           "." + Convert.ToString(cPeriodMonthFrom) + "-" + Convert.ToString(workspace_hour) +
-                                           "." + Convert.ToString(workspace_minute) + "\" height=\"" + Convert.ToString(h) +
-                                           "\" width=\"" + Convert.ToString((HourHeight * ((workspace_hour - cPeriodDayFrom) * 60 + workspace_minute - cPeriodMonthFrom) / 60d)) + "\">");
+                        Response.Write("<img src=\"img/booking/greenbuttk.gif\" alt=\"Free " + Convert.ToString(FreeHourFrom) +
+                                           "." + Convert.ToString(FreeMinuteFrom) + "-" + Convert.ToString(WorkHourTo) +
+                                           "." + Convert.ToString(WorkMinuteTo) + "\" height=\"" + Convert.ToString(h) +
+                                           "\" width=\"" + Convert.ToString((HourHeight * ((WorkHourTo - FreeHourFrom) * 60 + WorkMinuteTo - FreeMinuteFrom) / 60d)) + "\">");
                     }
                 }
                 else
                 {
-                    Response.Write("<img src=\"img/booking/greenbuttk.gif\" alt=\"All interval free " + Convert.ToString(maxhour) +
-                                     "." + Convert.ToString(maxminute) + "-" + Convert.ToString(workspace_hour) +
-                                     "." + Convert.ToString(workspace_minute) + "\" height=\"" + Convert.ToString(h) +
-                                     "\" width=\"" + Convert.ToString((HourHeight * ((workspace_hour - maxhour) * 60 + workspace_minute - maxminute) / 60d)) + "\">\r\n");
+                    Response.Write("<img src=\"img/booking/greenbuttk.gif\" alt=\"All interval free " + Convert.ToString(WorkHourFrom) +
+                                     "." + Convert.ToString(WorkMinuteFrom) + "-" + Convert.ToString(WorkHourTo) +
+                                     "." + Convert.ToString(WorkMinuteTo) + "\" height=\"" + Convert.ToString(h) +
+                                     "\" width=\"" + Convert.ToString((HourHeight * ((WorkHourTo - WorkHourFrom) * 60 + WorkMinuteTo - WorkMinuteFrom) / 60d)) + "\">\r\n");
                 }
 
                 reader2.Close();
@@ -894,10 +894,10 @@ public class ElreViaClass : System.Web.UI.Page
                        "    <td>");
 
         Response.Write(" <select id=\"resourcebusy_hour_from\" name=\"resourcebusy_hour_from\">");
-        for (i = (maxhour + 1); i <= (workspace_hour + 1); i++)
+        for (i = (WorkHourFrom + 1); i <= (WorkHourTo + 1); i++)
         {
             Response.Write("<option value=\"" + Hours[i] + "\"");
-            if (Convert.ToDouble(Hours[i]) == maxhour)
+            if (Convert.ToDouble(Hours[i]) == WorkHourFrom)
             {
                 Response.Write(" selected");
             }
@@ -909,7 +909,7 @@ public class ElreViaClass : System.Web.UI.Page
         for (i = 1; i <= 12; i++)
         {
             Response.Write("<option value=\"" + Minutes[i] + "\"");
-            if (Convert.ToDouble(Minutes[i]) == maxminute)
+            if (Convert.ToDouble(Minutes[i]) == WorkMinuteFrom)
             {
                 Response.Write(" selected");
             }
@@ -918,10 +918,10 @@ public class ElreViaClass : System.Web.UI.Page
         Response.Write("	</select>");
 
         Response.Write(" : <select id=\"resourcebusy_hour_to\" name=\"resourcebusy_hour_to\">");
-        for (i = (maxhour + 1); i <= (workspace_hour + 1); i++)
+        for (i = (WorkHourFrom + 1); i <= (WorkHourTo + 1); i++)
         {
             Response.Write("<option value=\"" + Hours[i] + "\"");
-            if (Convert.ToDouble(Hours[i]) == workspace_hour)
+            if (Convert.ToDouble(Hours[i]) == WorkHourTo)
             {
                 Response.Write(" selected");
             }
@@ -933,7 +933,7 @@ public class ElreViaClass : System.Web.UI.Page
         for (i = 1; i <= 12; i++)
         {
             Response.Write("<option value=\"" + Minutes[i] + "\"");
-            if (Convert.ToDouble(Minutes[i]) == workspace_minute)
+            if (Convert.ToDouble(Minutes[i]) == WorkMinuteTo)
             {
                 Response.Write(" selected");
             }
@@ -960,7 +960,7 @@ public class ElreViaClass : System.Web.UI.Page
     public void DisplayResource(int ID)
     {
         int HourHeight;
-        int iii = 0;
+        int FirstHour = 0;
         int i;
         int j;
 
@@ -972,15 +972,15 @@ public class ElreViaClass : System.Web.UI.Page
         int BookingMonth = 0;
         int BookingYear = 0;
 
-        int workspace_hour = 0;
-        int workspace_minute = 0;
-        int maxhour = 0;
-        int maxminute = 0;
+        int WorkHourTo = 0;
+        int WorkMinuteTo = 0;
+        int WorkHourFrom = 0;
+        int WorkMinuteFrom = 0;
 
         int GroupID = 0;
 
-        int cPeriodDayFrom = 0;
-        int cPeriodMonthFrom = 0;
+        int FreeHourFrom = 0;
+        int FreeMinuteFrom = 0;
 
         ReservationDay = int.Parse(DateTime.Today.ToString("dd"));
         ReservationMonth = int.Parse(DateTime.Today.ToString("MM"));
@@ -1123,19 +1123,19 @@ public class ElreViaClass : System.Web.UI.Page
                 reader2.Read();
                 if (!reader2.IsDBNull(0))
                 {
-                    maxhour = reader2.GetInt32(0);
+                    WorkHourFrom = reader2.GetInt32(0);
                 }
                 if (!reader2.IsDBNull(1))
                 {
-                    maxminute = reader2.GetInt32(1);
+                    WorkMinuteFrom = reader2.GetInt32(1);
                 }
                 if (!reader2.IsDBNull(2))
                 {
-                    workspace_hour = reader2.GetInt32(2);
+                    WorkHourTo = reader2.GetInt32(2);
                 }
                 if (!reader2.IsDBNull(3))
                 {
-                    workspace_minute = reader2.GetInt32(3);
+                    WorkMinuteTo = reader2.GetInt32(3);
                 }
 
                 Response.Write("<table border=0 cellspacing=0 cellpadding=0>\r\n");
@@ -1145,10 +1145,10 @@ public class ElreViaClass : System.Web.UI.Page
 
                 Response.Write("<td nowrap align=right><b>Resource\\Time</b></td>\r\n");
 
-                iii = reader2.GetInt32(0);
+                FirstHour = reader2.GetInt32(0);
                 if (reader2.GetInt32(1) > 0)
                 {
-                    iii = iii + 1;
+                    FirstHour = FirstHour + 1;
 
                     colspan = colspan + 1;
 
@@ -1157,7 +1157,7 @@ public class ElreViaClass : System.Web.UI.Page
                     Response.Write("</td>\r\n");
                 }
 
-                for (i = iii; i <= reader2.GetInt32(2); i++)
+                for (i = FirstHour; i <= reader2.GetInt32(2); i++)
                 {
                     colspan = colspan + 1;
                     Response.Write("<td align=center>");
@@ -1202,27 +1202,27 @@ public class ElreViaClass : System.Web.UI.Page
                                    "    <td width=1><img src=\"img/booking/1x1transp.gif\" height=1 width=" + Convert.ToString(HourHeight / 2d) + "></td>\r\n" +
                                    "    <td>\r\n");
 
-                    if (maxminute > 0)
+                    if (WorkMinuteFrom > 0)
                     {
-                        Response.Write("<img src=\"img/booking/violbuttk.gif\" height=1 width=" + Convert.ToString(HourHeight - HourHeight / 60d * maxminute) + ">");
+                        Response.Write("<img src=\"img/booking/violbuttk.gif\" height=1 width=" + Convert.ToString(HourHeight - HourHeight / 60d * WorkMinuteFrom) + ">");
                     }
 
-                    for (i = iii; i <= (workspace_hour - 1); i++)
+                    for (i = FirstHour; i <= (WorkHourTo - 1); i++)
                     {
                         Response.Write("<img src=\"img/booking/violbuttk.gif\" height=" + Convert.ToString(h / 3d) + " width=1>");
                         Response.Write("<img src=\"img/booking/violbuttk.gif\" height=1 width=" + Convert.ToString((HourHeight - 1)) + ">");
                     }
                     Response.Write("<img src=img/booking/violbuttk.gif height=" + Convert.ToString(h / 3d) + " width=1>");
 
-                    if (workspace_minute > 0)
+                    if (WorkMinuteTo > 0)
                     {
-                        Response.Write("<img src=\"img/booking/violbuttk.gif\" height=1 width=" + Convert.ToString(HourHeight - HourHeight / 60d * workspace_minute) + ">");
+                        Response.Write("<img src=\"img/booking/violbuttk.gif\" height=1 width=" + Convert.ToString(HourHeight - HourHeight / 60d * WorkMinuteTo) + ">");
                     }
 
                     Response.Write("<br>\r\n");
 
-                    cPeriodDayFrom = maxhour;
-                    cPeriodMonthFrom = maxminute;
+                    FreeHourFrom = WorkHourFrom;
+                    FreeMinuteFrom = WorkMinuteFrom;
 
                     myQuery2 = "SELECT id, resourcebusyhourstart, resourcebusyminutestart, resourcebusyhourend, resourcebusyminuteend, resourcebusyname, resourcebusyperson FROM tbl_resourcesbusy " +
                                "WHERE resourceid=" + Convert.ToString(reader1.GetInt32(0)) + " AND (#" + Convert.ToString(int.Parse(din2.ToString("dd"))) + "-" +
@@ -1237,12 +1237,12 @@ public class ElreViaClass : System.Web.UI.Page
                     {
                         while (reader2.Read())
                         {
-                            if ((reader2.GetInt32(1) * 60 + reader2.GetInt32(2)) > (cPeriodDayFrom * 60 + cPeriodMonthFrom))
+                            if ((reader2.GetInt32(1) * 60 + reader2.GetInt32(2)) > (FreeHourFrom * 60 + FreeMinuteFrom))
                             {
-                                Response.Write("<img src=\"img/booking/greenbuttk.gif\" alt=\"Free " + Convert.ToString(cPeriodDayFrom) +
-                                               "." + Convert.ToString(cPeriodMonthFrom) + "-" + Convert.ToString(reader2.GetInt32(1)) +
+                                Response.Write("<img src=\"img/booking/greenbuttk.gif\" alt=\"Free " + Convert.ToString(FreeHourFrom) +
+                                               "." + Convert.ToString(FreeMinuteFrom) + "-" + Convert.ToString(reader2.GetInt32(1)) +
                                                "." + Convert.ToString(reader2.GetInt32(2)) + "\" height=\"" + Convert.ToString(h) +
-                                               "\" width=\"" + Convert.ToString((HourHeight * ((reader2.GetInt32(1) - cPeriodDayFrom) * 60 + reader2.GetInt32(2) - cPeriodMonthFrom)) / 60d) + "\">");
+                                               "\" width=\"" + Convert.ToString((HourHeight * ((reader2.GetInt32(1) - FreeHourFrom) * 60 + reader2.GetInt32(2) - FreeMinuteFrom)) / 60d) + "\">");
                             }
 
                             if (reader2.GetInt32(2) < 10)
@@ -1290,24 +1290,24 @@ public class ElreViaClass : System.Web.UI.Page
                                            "\" height=\"" + Convert.ToString(h) + "\" width=\"" + Convert.ToString(decimal.Round(new decimal(HourHeight * ((reader2.GetInt32(3) - reader2.GetInt32(1)) * 60 + reader2.GetInt32(4) - reader2.GetInt32(2) - 1) / 60d), 0)) +
                                            "\"></a>");
 
-                            cPeriodDayFrom = reader2.GetInt32(3);
-                            cPeriodMonthFrom = reader2.GetInt32(4);
+                            FreeHourFrom = reader2.GetInt32(3);
+                            FreeMinuteFrom = reader2.GetInt32(4);
                         }
 
-                        if ((cPeriodDayFrom * 60 + cPeriodMonthFrom) < (workspace_hour * 60 + workspace_minute))
+                        if ((FreeHourFrom * 60 + FreeMinuteFrom) < (WorkHourTo * 60 + WorkMinuteTo))
                         {
-                            Response.Write("<img src=\"img/booking/greenbuttk.gif\" alt=\"Free " + Convert.ToString(cPeriodDayFrom) +
-                                               "." + Convert.ToString(cPeriodMonthFrom) + "-" + Convert.ToString(workspace_hour) +
-                                               "." + Convert.ToString(workspace_minute) + "\" height=\"" + Convert.ToString(h) +
-                                               "\" width=\"" + Convert.ToString((HourHeight * ((workspace_hour - cPeriodDayFrom) * 60 + workspace_minute - cPeriodMonthFrom) / 60d)) + "\">");
+                            Response.Write("<img src=\"img/booking/greenbuttk.gif\" alt=\"Free " + Convert.ToString(FreeHourFrom) +
+                                               "." + Convert.ToString(FreeMinuteFrom) + "-" + Convert.ToString(WorkHourTo) +
+                                               "." + Convert.ToString(WorkMinuteTo) + "\" height=\"" + Convert.ToString(h) +
+                                               "\" width=\"" + Convert.ToString((HourHeight * ((WorkHourTo - FreeHourFrom) * 60 + WorkMinuteTo - FreeMinuteFrom) / 60d)) + "\">");
                         }
                     }
                     else
                     {
-                        Response.Write("<img src=\"img/booking/greenbuttk.gif\" alt=\"All interval free " + Convert.ToString(maxhour) +
-                                         "." + Convert.ToString(maxminute) + "-" + Convert.ToString(workspace_hour) +
-                                         "." + Convert.ToString(workspace_minute) + "\" height=\"" + Convert.ToString(h) +
-                                         "\" width=\"" + Convert.ToString((HourHeight * ((workspace_hour - maxhour) * 60 + workspace_minute - maxminute) / 60d)) + "\">\r\n");
+                        Response.Write("<img src=\"img/booking/greenbuttk.gif\" alt=\"All interval free " + Convert.ToString(WorkHourFrom) +
+                                         "." + Convert.ToString(WorkMinuteFrom) + "-" + Convert.ToString(WorkHourTo) +
+                                         "." + Convert.ToString(WorkMinuteTo) + "\" height=\"" + Convert.ToString(h) +
+                                         "\" width=\"" + Convert.ToString((HourHeight * ((WorkHourTo - WorkHourFrom) * 60 + WorkMinuteTo - WorkMinuteFrom) / 60d)) + "\">\r\n");
                     }
 
                     reader2.Close();
@@ -1458,10 +1458,10 @@ public class ElreViaClass : System.Web.UI.Page
                        "    <td>");
 
         Response.Write(" <select id=\"resourcebusy_hour_from\" name=\"resourcebusy_hour_from\">");
-        for (i = (maxhour + 1); i <= (workspace_hour + 1); i++)
+        for (i = (WorkHourFrom + 1); i <= (WorkHourTo + 1); i++)
         {
             Response.Write("<option value=\"" + Hours[i] + "\"");
-            if (Convert.ToDouble(Hours[i]) == maxhour)
+            if (Convert.ToDouble(Hours[i]) == WorkHourFrom)
             {
                 Response.Write(" selected");
             }
@@ -1473,7 +1473,7 @@ public class ElreViaClass : System.Web.UI.Page
         for (i = 1; i <= 12; i++)
         {
             Response.Write("<option value=\"" + Minutes[i] + "\"");
-            if (Convert.ToDouble(Minutes[i]) == maxminute)
+            if (Convert.ToDouble(Minutes[i]) == WorkMinuteFrom)
             {
                 Response.Write(" selected");
             }
@@ -1482,10 +1482,10 @@ public class ElreViaClass : System.Web.UI.Page
         Response.Write("	</select>");
 
         Response.Write(" : <select id=\"resourcebusy_hour_to\" name=\"resourcebusy_hour_to\">");
-        for (i = (maxhour + 1); i <= (workspace_hour + 1); i++)
+        for (i = (WorkHourFrom + 1); i <= (WorkHourTo + 1); i++)
         {
             Response.Write("<option value=\"" + Hours[i] + "\"");
-            if (Convert.ToDouble(Hours[i]) == workspace_hour)
+            if (Convert.ToDouble(Hours[i]) == WorkHourTo)
             {
                 Response.Write(" selected");
             }
@@ -1497,7 +1497,7 @@ public class ElreViaClass : System.Web.UI.Page
         for (i = 1; i <= 12; i++)
         {
             Response.Write("<option value=\"" + Minutes[i] + "\"");
-            if (Convert.ToDouble(Minutes[i]) == workspace_minute)
+            if (Convert.ToDouble(Minutes[i]) == WorkMinuteTo)
             {
                 Response.Write(" selected");
             }
@@ -1523,7 +1523,7 @@ public class ElreViaClass : System.Web.UI.Page
 
     public void SubmitNewReservationResourceBtn(int ID, String Redirect)
     {
-        bool Zanyato = true;
+        bool Busy = true;
         int dayfrom;
         int dayto;
         int monthfrom;
@@ -1546,7 +1546,7 @@ public class ElreViaClass : System.Web.UI.Page
         int BookingHourEnd;
         int BookingMinuteEnd;
         int resource_id;
-        String mytmp;
+        String BookingName;
 
         if (Request["resource_id"] != null)
         {
@@ -1704,7 +1704,7 @@ public class ElreViaClass : System.Web.UI.Page
 
         if (Request["resourcebusymonday"] != null)
         {
-            if (String.Compare(Request["resourcebusymonday"].ToString(), "on") == 0)
+            if (String.Compare(Request["resourcebusymonday"], "on") == 0)
             {
                 BookingMonday = true;
             }
@@ -1716,7 +1716,7 @@ public class ElreViaClass : System.Web.UI.Page
 
         if (Request["resourcebusytuesday"] != null)
         {
-            if (String.Compare(Request["resourcebusytuesday"].ToString(), "on") == 0)
+            if (String.Compare(Request["resourcebusytuesday"], "on") == 0)
             {
                 BookingTuesday = true;
             }
@@ -1728,7 +1728,7 @@ public class ElreViaClass : System.Web.UI.Page
 
         if (Request["resourcebusywednesday"] != null)
         {
-            if (String.Compare(Request["resourcebusywednesday"].ToString(), "on") == 0)
+            if (String.Compare(Request["resourcebusywednesday"], "on") == 0)
             {
                 BookingWednesday = true;
             }
@@ -1740,7 +1740,7 @@ public class ElreViaClass : System.Web.UI.Page
 
         if (Request["resourcebusythursday"] != null)
         {
-            if (String.Compare(Request["resourcebusythursday"].ToString(), "on") == 0)
+            if (String.Compare(Request["resourcebusythursday"], "on") == 0)
             {
                 BookingThursday = true;
             }
@@ -1752,7 +1752,7 @@ public class ElreViaClass : System.Web.UI.Page
 
         if (Request["resourcebusyfriday"] != null)
         {
-            if (String.Compare(Request["resourcebusyfriday"].ToString(), "on") == 0)
+            if (String.Compare(Request["resourcebusyfriday"], "on") == 0)
             {
                 BookingFriday = true;
             }
@@ -1764,7 +1764,7 @@ public class ElreViaClass : System.Web.UI.Page
 
         if (Request["resourcebusysaturday"] != null)
         {
-            if (String.Compare(Request["resourcebusysaturday"].ToString(), "on") == 0)
+            if (String.Compare(Request["resourcebusysaturday"], "on") == 0)
             {
                 BookingSaturday = true;
             }
@@ -1776,7 +1776,7 @@ public class ElreViaClass : System.Web.UI.Page
 
         if (Request["resourcebusysunday"] != null)
         {
-            if (String.Compare(Request["resourcebusysunday"].ToString(), "on") == 0)
+            if (String.Compare(Request["resourcebusysunday"], "on") == 0)
             {
                 BookingSunday = true;
             }
@@ -1795,21 +1795,21 @@ public class ElreViaClass : System.Web.UI.Page
             Microsoft.VisualBasic.FirstWeekOfYear.Jan1)));
 
         BookingDescription = "&nbsp;";
-        mytmp = "&nbsp;";
+        BookingName = "&nbsp;";
         BookingPerson = "&nbsp;";
 
         if (Request["resourcebusyname"] != null)
         {
-            mytmp = Request["resourcebusyname"].ToString();
-            if (Strings.Len(mytmp) == 0)
+            BookingName = Request["resourcebusyname"];
+            if (Strings.Len(BookingName) == 0)
             {
-                mytmp = "&nbsp;";
+                BookingName = "&nbsp;";
             }
         }
 
         if (Request["resourcebusydescription"] != null)
         {
-            BookingDescription = Request["resourcebusydescription"].ToString();
+            BookingDescription = Request["resourcebusydescription"];
             if (Strings.Len(BookingDescription) == 0)
             {
                 BookingDescription = "&nbsp;";
@@ -1874,12 +1874,12 @@ public class ElreViaClass : System.Web.UI.Page
                     {
                         while (reader3.Read())
                         {
-                            Zanyato = true;
+                            Busy = true;
                         }
                     }
                     else
                     {
-                        Zanyato = false;
+                        Busy = false;
                     }
 
                     reader3.Close();
@@ -1888,7 +1888,7 @@ public class ElreViaClass : System.Web.UI.Page
             }
             reader1.Close();
 
-            if (!Zanyato)
+            if (!Busy)
             {
                 myQuery4 = "INSERT INTO tbl_resourcesbusy (resourceid, resourcebusydate, resourcebusyhourstart, resourcebusyminutestart, resourcebusyhourend, resourcebusyminuteend, resourcebusyname, resourcebusydescription, resourcebusyperson) VALUES (" +
                        Convert.ToString(resource_id) + ", " + BookingFromDate + ", " +
@@ -1896,7 +1896,7 @@ public class ElreViaClass : System.Web.UI.Page
                        Convert.ToString(BookingHourEnd) + ", " + Convert.ToString(BookingMinuteEnd) + ", ?, ?, ?)";
 
                 cmd4 = new OleDbCommand(myQuery4, cn4);
-                cmd4.Parameters.AddWithValue("?", mytmp);
+                cmd4.Parameters.AddWithValue("?", BookingName);
                 cmd4.Parameters.AddWithValue("?", BookingDescription);
                 cmd4.Parameters.AddWithValue("?", BookingPerson);
                 cmd4.ExecuteNonQuery();
@@ -1908,12 +1908,8 @@ public class ElreViaClass : System.Web.UI.Page
         }
         else if (lengthdiff > 0)
         {
-            int ii;
-
             for (i = 0; i <= lengthdiff; i++)
             {
-                ii = Convert.ToInt32(FromDate.DayOfWeek);
-
                 if (((FromDate.DayOfWeek == DayOfWeek.Sunday) & (BookingSunday == true)) |
                     ((FromDate.DayOfWeek == DayOfWeek.Monday) & (BookingMonday == true)) |
                     ((FromDate.DayOfWeek == DayOfWeek.Tuesday) & (BookingTuesday == true)) |
@@ -1963,12 +1959,12 @@ public class ElreViaClass : System.Web.UI.Page
                             {
                                 while (reader3.Read())
                                 {
-                                    Zanyato = true;
+                                    Busy = true;
                                 }
                             }
                             else
                             {
-                                Zanyato = false;
+                                Busy = false;
                             }
 
                             reader3.Close();
@@ -1977,7 +1973,7 @@ public class ElreViaClass : System.Web.UI.Page
                     }
                     reader1.Close();
 
-                    if (!Zanyato)
+                    if (!Busy)
                     {
                         myQuery4 = "INSERT INTO tbl_resourcesbusy (resourceid, resourcebusydate, resourcebusyhourstart, resourcebusyminutestart, resourcebusyhourend, resourcebusyminuteend, resourcebusyname, resourcebusydescription, resourcebusyperson) VALUES (" +
                                Convert.ToString(resource_id) + ", " + BookingFromDate + ", " +
@@ -1985,7 +1981,7 @@ public class ElreViaClass : System.Web.UI.Page
                                Convert.ToString(BookingHourEnd) + ", " + Convert.ToString(BookingMinuteEnd) + ", ?, ?, ?)";
 
                         cmd4 = new OleDbCommand(myQuery4, cn4);
-                        cmd4.Parameters.AddWithValue("?", mytmp);
+                        cmd4.Parameters.AddWithValue("?", BookingName);
                         cmd4.Parameters.AddWithValue("?", BookingDescription);
                         cmd4.Parameters.AddWithValue("?", BookingPerson);
                         cmd4.ExecuteNonQuery();
@@ -2005,7 +2001,7 @@ public class ElreViaClass : System.Web.UI.Page
         cn2.Close();
         cn1.Close();
 
-        if (!Zanyato)
+        if (!Busy)
         {
             if (String.Compare(Redirect, "viewresourcegroup") == 0)
             {
@@ -2651,7 +2647,7 @@ public class ElreViaClass : System.Web.UI.Page
             BookingPerson = HttpContext.Current.User.Identity.Name;
         }
 
-        bool Zanyato = true;
+        bool Busy = true;
         int GroupID = 0;
 
         cn1 = new OleDbConnection(myConn1);
@@ -2688,16 +2684,16 @@ public class ElreViaClass : System.Web.UI.Page
 
                 if (reader2.GetInt32(0) >= reader1.GetInt32(1))
                 {
-                    Zanyato = true;
+                    Busy = true;
                 }
                 else
                 {
-                    Zanyato = false;
+                    Busy = false;
                 }
             }
             else
             {
-                Zanyato = false;
+                Busy = false;
             }
 
             reader2.Close();
@@ -2708,7 +2704,7 @@ public class ElreViaClass : System.Web.UI.Page
         cn2.Close();
         cn1.Close();
 
-        if (!Zanyato)
+        if (!Busy)
         {
             cn1 = new OleDbConnection(myConn1);
             cn1.Open();

@@ -62,7 +62,7 @@ public class PrileVioClass : System.Web.UI.Page
         }
         else
         {
-            Act = Request["act"].ToString();
+            Act = Request["act"];
         }
 
         int ID;
@@ -80,7 +80,7 @@ public class PrileVioClass : System.Web.UI.Page
         string Redirect = "";
         if (Information.IsNothing(Request["redirect"]) == false)
         {
-            Redirect = Request["redirect"].ToString();
+            Redirect = Request["redirect"];
         }
 
         string AssignedTo;
@@ -90,7 +90,7 @@ public class PrileVioClass : System.Web.UI.Page
         }
         else
         {
-            AssignedTo = Request["assignedto"].ToString();
+            AssignedTo = Request["assignedto"];
         }
 
         string ActForTickets;
@@ -100,7 +100,7 @@ public class PrileVioClass : System.Web.UI.Page
         }
         else
         {
-            ActForTickets = Request["actfortickets"].ToString();
+            ActForTickets = Request["actfortickets"];
         }
 
         int SelectedCategoryFromTree;
@@ -1204,7 +1204,7 @@ public class PrileVioClass : System.Web.UI.Page
         }
         else
         {
-            TicketCategory = Request["ticket_category"].ToString();
+            TicketCategory = Request["ticket_category"];
         }
 
         // текущий статус
@@ -1214,7 +1214,7 @@ public class PrileVioClass : System.Web.UI.Page
         }
         else
         {
-            TicketStatus = Request["ticket_status"].ToString();
+            TicketStatus = Request["ticket_status"];
         }
 
         // проблема
@@ -1224,7 +1224,7 @@ public class PrileVioClass : System.Web.UI.Page
         }
         else
         {
-            TicketProblem = Request["ticket_problem"].ToString();
+            TicketProblem = Request["ticket_problem"];
         }
         TicketProblem = SpecCharReplace.Replace(TicketProblem, "&#039;");
 
@@ -1235,7 +1235,7 @@ public class PrileVioClass : System.Web.UI.Page
         }
         else
         {
-            TicketAction = Request["ticket_current_action"].ToString();
+            TicketAction = Request["ticket_current_action"];
         }
         TicketAction = SpecCharReplace.Replace(TicketAction, "&#039;");
 
@@ -1342,7 +1342,7 @@ public class PrileVioClass : System.Web.UI.Page
         }
         else
         {
-            TicketBy = Request["user_login"].ToString();
+            TicketBy = Request["user_login"];
         }
 
         // Ответственный
@@ -1352,7 +1352,7 @@ public class PrileVioClass : System.Web.UI.Page
         }
         else
         {
-            TicketAssignTo = Request["assigned_to_login"].ToString();
+            TicketAssignTo = Request["assigned_to_login"];
         }
 
         // Приоритет

@@ -93,9 +93,9 @@ Public Class IOSClass
 
         ' Both script blocks only define functions and prototypes, so they can come before the
         ' markup; the constructor call that uses them is written later, after the menu markup.
-        DisplyaRadMenuJS()
+        DisplayRadMenuJS()
 
-        DisplyaRadNavigationJS()
+        DisplayRadNavigationJS()
 
 
         ' Stays 0 when tbl_configs has no row or the column is NULL, and the image request below
@@ -176,7 +176,7 @@ Public Class IOSClass
         Dim i As Integer, myQuery As String, dr As OleDbDataReader
         ' Holds GetParent's result for each row; only the test against zero is used, and a
         ' positive value means the item has at least one visible child.
-        Dim cut As Integer = 0
+        Dim LastChildID As Integer = 0
         cn = New OleDbConnection(myConn1)
         cn.Open()
 
@@ -195,9 +195,9 @@ Public Class IOSClass
         While dr.Read()
             ' GetParent opens its own connection, so this method's reader stays open on cn while
             ' the check runs.
-            cut = GetParent(dr.GetInt32(0))
+            LastChildID = GetParent(dr.GetInt32(0))
 
-            If cut > 0 Then
+            If LastChildID > 0 Then
                 ' The submenu span is produced before this item's cell and goes straight into
                 ' lb_MenuText. The current index i is passed so that the span's rmParent names
                 ' this item's cell id.
@@ -209,7 +209,7 @@ Public Class IOSClass
             text &= vbCrLf & "		<td><table id=""Radmenu" & Suffix & "_i" & i & """" & _
             " onmouseout=""Radmenu" & Suffix & ".Out(this);"
 
-            If cut > 0 And Not dr.GetBoolean(6) Then
+            If LastChildID > 0 And Not dr.GetBoolean(6) Then
                 ' Leaving the item starts the delayed hide of its submenu. The submenu's name is
                 ' Radmenu, the suffix, an underscore and the item ID, for example Radmenu172_15
                 ' for ID 15, which is the same id GetMenuItems gives that span.
@@ -225,7 +225,7 @@ Public Class IOSClass
             """ onmouseover=""Radmenu" & Suffix & ".Over(this);"
 
 
-            If cut > 0 And Not dr.GetBoolean(6) Then
+            If LastChildID > 0 And Not dr.GetBoolean(6) Then
                 text &= "Radmenu" & Suffix & ".ShowGroup(this,'Radmenu" & Suffix & "_" & dr.GetInt32(0) & "');"
             End If
 
@@ -240,7 +240,7 @@ Public Class IOSClass
             ' rmChild alone links the item to its submenu on the client, because PopulateGroup
             ' creates child groups only from this attribute. It is written only for enabled items,
             ' and only when GetMenuItems has produced the span it names.
-            If cut > 0 And Not dr.GetBoolean(6) Then
+            If LastChildID > 0 And Not dr.GetBoolean(6) Then
                 text &= " rmChild=""Radmenu" & Suffix & "_" & dr.GetInt32(0) & """"
             End If
 
@@ -312,7 +312,7 @@ Public Class IOSClass
         ' ID of the last one, or 0 when there are none. Callers only test for a value above 0, so
         ' this relies on menu IDs being positive. It opens its own connection and is called once
         ' for each listed item by both menu builders.
-        Dim cut As Integer = 0
+        Dim LastChildID As Integer = 0
         cn = New OleDbConnection(myConn1)
         cn.Open()
 
@@ -323,13 +323,13 @@ Public Class IOSClass
         dr = Cmd.ExecuteReader()
 
         While dr.Read()
-            cut = dr.GetInt32(0)
+            LastChildID = dr.GetInt32(0)
         End While
 
         dr.Close()
         cn.Close()
 
-        GetParent = cut
+        GetParent = LastChildID
     End Function
     '---------------------------------------------------------------------------------------------------------- 
     Function GetParentExpDir(ByVal ParentID As Integer) As String
@@ -337,10 +337,10 @@ Public Class IOSClass
         Dim cn As OleDbConnection, Cmd As OleDbCommand, myQuery As String, dr As OleDbDataReader
         ' Reads the rmExpDir column of the row whose ID is given, which is the parent of the
         ' submenu being built, so the opening direction is stored on the parent row. With several
-        ' matches the last one wins. With none, cut stays Nothing and the span gets rmExpDir="",
+        ' matches the last one wins. With none, ExpDir stays Nothing and the span gets rmExpDir="",
         ' which PopulateGroup ignores, leaving the client default of down. CalcExpandX and
         ' CalcExpandY handle down, right, up and left.
-        Dim cut As String
+        Dim ExpDir As String
         cn = New OleDbConnection(myConn1)
         cn.Open()
 
@@ -350,13 +350,13 @@ Public Class IOSClass
         dr = Cmd.ExecuteReader()
 
         While dr.Read()
-            cut = dr("rmExpDir").ToString()
+            ExpDir = dr("rmExpDir").ToString()
         End While
 
         dr.Close()
         cn.Close()
 
-        GetParentExpDir = cut
+        GetParentExpDir = ExpDir
     End Function
     '---------------------------------------------------------------------------------------------------------- 
     Function GetParentIsBgLine(ByVal ParentID As Integer) As Boolean
@@ -364,7 +364,7 @@ Public Class IOSClass
         Dim cn As OleDbConnection, Cmd As OleDbCommand, myQuery As String, dr As OleDbDataReader
         ' Reads the IsBgLine flag of the row with the given ID, the parent of the submenu being
         ' built, so the striped look is chosen per submenu on its parent row.
-        Dim cut As String
+        Dim IsBgLine As String
         cn = New OleDbConnection(myConn1)
         cn.Open()
 
@@ -373,13 +373,13 @@ Public Class IOSClass
         dr = Cmd.ExecuteReader()
 
         While dr.Read()
-            cut = dr.GetBoolean(0)
+            IsBgLine = dr.GetBoolean(0)
         End While
 
         dr.Close()
         cn.Close()
 
-        GetParentIsBgLine = cut
+        GetParentIsBgLine = IsBgLine
     End Function
     '---------------------------------------------------------------------------------------------------------- 
     Sub GetMenuItems(ByVal ParentID As Integer, ByVal Suffix As String, ByVal ParentCount As Integer)
@@ -390,7 +390,7 @@ Public Class IOSClass
         ' branch hangs under.
         Dim cn As OleDbConnection, Cmd As OleDbCommand
         Dim i As Integer, myQuery As String, dr As OleDbDataReader
-        Dim cut As Integer = 0, ExpDir As String
+        Dim LastChildID As Integer = 0, ExpDir As String
 
         'получаем имеет ли итем горизонтальную линию
         Dim IsBgLine As Boolean = GetParentIsBgLine(ParentID)
@@ -410,11 +410,11 @@ Public Class IOSClass
         Dim text As String
 
         While dr.Read()
-            cut = GetParent(dr.GetInt32(0))
+            LastChildID = GetParent(dr.GetInt32(0))
 
             ' Descends only for enabled items with visible children; a disabled item with children
             ' gets the greyed arrow below but no submenu span.
-            If cut > 0 And Not dr.GetBoolean(6) Then
+            If LastChildID > 0 And Not dr.GetBoolean(6) Then
                 ' The new suffix appends this row's ParentID column, which equals the current
                 ' ParentID. Traced: under top item 15 this method runs with Suffix 172. For child
                 ' 40 it recurses with Suffix 172_15, and that call names its span
@@ -432,7 +432,7 @@ Public Class IOSClass
             text &= "			<td><table id=""Radmenu" & Suffix & "_" & ParentID & "_i" & i & """ onmouseout=""Radmenu" & NumMenu & ".Out(this);"
 
 
-            If cut > 0 And Not dr.GetBoolean(6) Then
+            If LastChildID > 0 And Not dr.GetBoolean(6) Then
                 ' The group name matches the span id produced by the recursive call, for example
                 ' Radmenu172_15_40.
                 text &= "Radmenu" & NumMenu & ".HideGroup(this,'Radmenu" & Suffix & "_" & dr.GetInt32(1) & "_" & dr.GetInt32(0) & "');"
@@ -452,13 +452,13 @@ Public Class IOSClass
             """ rmLab=""File"" class=""" & IIf(dr.GetBoolean(6), "MenuItemDisabled", "MenuItem") & _
             """ onmouseover=""Radmenu" & NumMenu & ".Over(this);"
 
-            If cut > 0 And Not dr.GetBoolean(6) Then
+            If LastChildID > 0 And Not dr.GetBoolean(6) Then
                 text &= "Radmenu" & NumMenu & ".ShowGroup(this,'Radmenu" & Suffix & "_" & dr.GetInt32(1) & "_" & dr.GetInt32(0) & "');"
             End If
 
             text &= """ cellspacing=""0"" rmCssOver=""" & IIf(dr.GetBoolean(6), "MenuItemDisabled"" rmDisabled=""true", "MenuItemOver") & """"
 
-            If cut > 0 And Not dr.GetBoolean(6) Then
+            If LastChildID > 0 And Not dr.GetBoolean(6) Then
                 ' Written under the same condition as the recursive call above, so every rmChild
                 ' names a span that exists.
                 text &= " rmChild=""Radmenu" & Suffix & "_" & dr.GetInt32(1) & "_" & dr.GetInt32(0) & """"
@@ -482,8 +482,8 @@ Public Class IOSClass
             ' evaluates both branches, which is harmless here because each is a constant string.
             ' No rmRight is written, so the client never swaps the arrow.
             text &= "					<td width=""5px"" align=""Right"">" & _
-            IIf(cut > 0 And Not dr.GetBoolean(6), "<img src=""img/menu/arrow_right.gif"">", _
-            IIf(cut > 0 And dr.GetBoolean(6), "<img src=""img/menu/arrow_right_disable.gif"">", _
+            IIf(LastChildID > 0 And Not dr.GetBoolean(6), "<img src=""img/menu/arrow_right.gif"">", _
+            IIf(LastChildID > 0 And dr.GetBoolean(6), "<img src=""img/menu/arrow_right_disable.gif"">", _
             "&nbsp;")) & "</td>" & vbCrLf
             text &= "				</tr>" & vbCrLf
             text &= "			</table>" & vbCrLf
@@ -520,7 +520,7 @@ Public Class IOSClass
     'этот Java-скрипт повышает удобство пользования меню                        **
     '				****************************************************************  
     '---------------------------------------------------------------------------------------------------------- 
-    Sub DisplyaRadMenuJS()
+    Sub DisplayRadMenuJS()
         ' Emits the client menu library as one script block. RadMenuItem stands for one item
         ' table, RadMenuGroup for one span of items, and RadMenu rebuilds the tree from the markup
         ' and routes the inline handlers to the right object. Hover state is kept with timers:
@@ -1554,7 +1554,7 @@ Public Class IOSClass
     ''' underline. The writes add no line breaks, so the block arrives as one line, which works
     ''' because every statement ends in a brace or a semicolon.
     ''' </summary>
-    Sub DisplyaRadNavigationJS()
+    Sub DisplayRadNavigationJS()
         Response.Write("<script language=""javascript"">")
         Response.Write("function toggleNodes(node)")
         Response.Write("{")

@@ -47,7 +47,7 @@ Public Class ElreViaAdmClass
         Dim pAct1 As String = ""
         Dim pID1 As Integer = 0
         If Not IsNothing(Request("act")) Then
-            pAct1 = Request("act").ToString()
+            pAct1 = Request("act")
         End If
         If Not IsNothing(Request("id")) Then
             pID1 = Int32.Parse(Request("id"))

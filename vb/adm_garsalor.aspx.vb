@@ -34,7 +34,7 @@ Public Class GarsaLorAdmClass
         
         Dim act As String
         If (Not IsNothing(Request("act"))) Then
-            act = Request("act").ToString
+            act = Request("act")
         Else
             act = ""
         End If
@@ -551,13 +551,13 @@ Public Class GarsaLorAdmClass
 
         ' The user elected to submit the information
         if Not IsNothing(Request("newstitle")) Then
-            myNewsTitle = Request("newstitle").ToString
+            myNewsTitle = Request("newstitle")
         else
             myNewsTitle = ""
         end if
 
         if Not IsNothing(Request("newsbody")) Then
-            myNewsBody = Request("newsbody").ToString
+            myNewsBody = Request("newsbody")
         else
             myNewsBody = ""
         end if
@@ -595,7 +595,7 @@ Public Class GarsaLorAdmClass
         myDateTimeStr = "#" & myVisibleDate_Day & "-" & MonthNamesShot(myVisibleDate_Month) & "-" & myVisibleDate_Year & "#"
 
         if Not IsNothing(Request("newsisvisible")) Then
-            if (Request("newsisvisible").ToString="on") then myNewsIsVisible = True
+            if (Request("newsisvisible")="on") then myNewsIsVisible = True
         Else
             myNewsIsVisible = False
         End If
@@ -976,13 +976,13 @@ Public Class GarsaLorAdmClass
         
         ' The user elected to submit the information
         if Not IsNothing(Request("newsgroupname")) Then
-            myNewsTitle = Request("newsgroupname").ToString
+            myNewsTitle = Request("newsgroupname")
         else
             myNewsTitle = ""
         end if
 
         if Not IsNothing(Request("newsgroupdescription")) Then
-            myNewsDescription = Request("newsgroupdescription").ToString
+            myNewsDescription = Request("newsgroupdescription")
         else
             myNewsDescription = ""
         end if
@@ -1018,7 +1018,7 @@ Public Class GarsaLorAdmClass
         myDateTimeStr = "#" & myVisibleDate_Day & "-" & MonthNamesShot(myVisibleDate_Month) & "-" & myVisibleDate_Year & "#"
 
         if Not IsNothing(Request("newsgroupisvisible")) Then
-            if (Request("newsgroupisvisible").ToString="on") then myNewsIsVisible = True
+            if (Request("newsgroupisvisible")="on") then myNewsIsVisible = True
         Else
             myNewsIsVisible = False
         End If

@@ -43,7 +43,7 @@ Public Class IXDEZOMainAdmClass
 
         ' Defines what do
         If Not (IsNothing(Request.Item("act"))) Then
-            whatdo = Request.Item("act").ToString()
+            whatdo = Request.Item("act")
         Else
             ' A missing act and an empty act= both end up as the empty string, which selects the
             ' frameset at the end of the dispatch.
@@ -271,12 +271,12 @@ Public Class IXDEZOMainAdmClass
         Response.Write("<table border=""0"" cellspacing=""0"" cellpadding=""0"">")
         Response.Write("<tr valign=""bottom"">")
 
-        Dim subtaboffst As Integer
+        Dim SubTabOffset As Integer
         ' Sets the width of the spacer before the notch image so that the notch sits under the
         ' active tab. The 111 equals the 107 px inactive tab plus the 4 px dash. Tab 0 gives 215,
         ' and tab 1 gives 215 + 111 = 326. An out-of-range tab still moves the notch; tab 2 gives
         ' 437.
-        subtaboffst = 215 + (111 * TabSet)
+        SubTabOffset = 215 + (111 * TabSet)
 
         ' A dash is added only when TabSet is above a tab's index. Tab 0 therefore has no dash,
         ' while tab 1 puts one before General and none before Settings.
@@ -385,9 +385,9 @@ Public Class IXDEZOMainAdmClass
         Response.Write("<table width=""100%"" border=""0"" cellspacing=""0"" cellpadding=""0"">")
         Response.Write("<tr>")
         Response.Write("<td><img src=""img/bar_topleft.gif"" width=""5"" height=""14"" border=""0""></td>")
-        ' Stretches this spacer to subtaboffst pixels, which shifts the 121 px notch image to the
+        ' Stretches this spacer to SubTabOffset pixels, which shifts the 121 px notch image to the
         ' right.
-        Response.Write("<td background=""img/bar_topbg.gif""><img src=""img/pix.gif"" width=""" + CType(subtaboffst, String) + """ height=""14"" border=""0""></td>")
+        Response.Write("<td background=""img/bar_topbg.gif""><img src=""img/pix.gif"" width=""" + CType(SubTabOffset, String) + """ height=""14"" border=""0""></td>")
         Response.Write("<td><img src=""img/tab_btm.gif"" width=""121"" height=""14"" border=""0""></td>")
         Response.Write("<td width=""100%"" background=""img/bar_topbg.gif""><img src=""img/pix.gif"" width=""1"" height=""14"" border=""0""></td>")
         Response.Write("<td><img src=""img/bar_topright.gif"" width=""5"" height=""14"" border=""0""></td>")
@@ -448,7 +448,7 @@ Public Class IXDEZOMainAdmClass
     ''' menu below does. WidthButton and AlignButton go on the outer table, and ImgButton is the
     ''' 20x19 icon.
     ''' </summary>
-    Sub DisplayButton1(ByVal WidthButton As String, ByVal AlignButton As String, ByVal TextOnButton As String, ByVal JSOnClickEventButton As String, ByVal ImgButton As String)
+    Sub DisplayButton(ByVal WidthButton As String, ByVal AlignButton As String, ByVal TextOnButton As String, ByVal JSOnClickEventButton As String, ByVal ImgButton As String)
         Response.Write("<table border=0 cellspacing=0 cellpadding=0 width=""" & WidthButton & """ align=" & AlignButton & ">")
         Response.Write("<tr>")
         Response.Write("<td bgcolor=""white""><img src=""img/pix.gif"" width=1 height=1 border=0></td>")
@@ -499,17 +499,17 @@ Public Class IXDEZOMainAdmClass
 
         ' Buttons are 150 px wide, centred and separated by br tags. Inside an onclick attribute,
         ' the javascript: prefix is read as a script label and does not change what runs.
-        Call DisplayButton1("150", "center", "New employeer", "javascript:parent.right.location='" + ScriptEmployeesName + "?act=newuser';", "img/ico_adduser.gif")
+        Call DisplayButton("150", "center", "New employeer", "javascript:parent.right.location='" + ScriptEmployeesName + "?act=newuser';", "img/ico_adduser.gif")
         Response.Write("<br>")
-        Call DisplayButton1("150", "center", "Employees list", "javascript:parent.right.location='" + ScriptEmployeesName + "?act=listusers';", "img/ico_forum.gif")
+        Call DisplayButton("150", "center", "Employees list", "javascript:parent.right.location='" + ScriptEmployeesName + "?act=listusers';", "img/ico_forum.gif")
         Response.Write("<br>")
-        Call DisplayButton1("150", "center", "Departments list", "javascript:parent.right.location='" + ScriptEmployeesName + "?act=listdepts';", "img/ico_forum.gif")
+        Call DisplayButton("150", "center", "Departments list", "javascript:parent.right.location='" + ScriptEmployeesName + "?act=listdepts';", "img/ico_forum.gif")
         Response.Write("<br>")
-        Call DisplayButton1("150", "center", "Employees search", "javascript:parent.right.location='" + ScriptEmployeesName + "?act=finduseranddepts';", "img/ico_eye.gif")
+        Call DisplayButton("150", "center", "Employees search", "javascript:parent.right.location='" + ScriptEmployeesName + "?act=finduseranddepts';", "img/ico_eye.gif")
         Response.Write("<br>")
-        Call DisplayButton1("150", "center", "Employees status list", "javascript:parent.right.location='" + ScriptEmployeesName + "?act=liststatus';", "img/ico_forum.gif")
+        Call DisplayButton("150", "center", "Employees status list", "javascript:parent.right.location='" + ScriptEmployeesName + "?act=liststatus';", "img/ico_forum.gif")
         Response.Write("<br>")
-        Call DisplayButton1("150", "center", "Locations list", "javascript:parent.right.location='" + ScriptEmployeesName + "?act=listlocations';", "img/ico_forum.gif")
+        Call DisplayButton("150", "center", "Locations list", "javascript:parent.right.location='" + ScriptEmployeesName + "?act=listlocations';", "img/ico_forum.gif")
     End Sub
 
     ''' <summary>
@@ -530,13 +530,13 @@ Public Class IXDEZOMainAdmClass
         Response.Write("<body bgcolor=""#4587D8"" leftmargin=0 topmargin=0 rightmargin=0 bottommargin=0 marginwidth=0 marginheight=0>")
         Response.Write("<br>")
 
-        Call DisplayButton1("150", "center", "New mail group", "javascript:parent.right.location='" + ScriptMailGroupsName + "?act=newmailgroup';", "img/ico_adduser.gif")
+        Call DisplayButton("150", "center", "New mail group", "javascript:parent.right.location='" + ScriptMailGroupsName + "?act=newmailgroup';", "img/ico_adduser.gif")
         Response.Write("<br>")
-        Call DisplayButton1("150", "center", "mail groups list", "javascript:parent.right.location='" + ScriptMailGroupsName + "?act=listmailgroups';", "img/ico_forum.gif")
+        Call DisplayButton("150", "center", "mail groups list", "javascript:parent.right.location='" + ScriptMailGroupsName + "?act=listmailgroups';", "img/ico_forum.gif")
         Response.Write("<br>")
-        Call DisplayButton1("150", "center", "Make spam", "javascript:parent.right.location='" + ScriptMailGroupsName + "?act=formcreatespam';", "img/ico_forum.gif")
+        Call DisplayButton("150", "center", "Make spam", "javascript:parent.right.location='" + ScriptMailGroupsName + "?act=formcreatespam';", "img/ico_forum.gif")
         Response.Write("<br>")
-        Call DisplayButton1("150", "center", "Sended spams list", "javascript:parent.right.location='" + ScriptMailGroupsName + "?act=listspam';", "img/ico_forum.gif")
+        Call DisplayButton("150", "center", "Sended spams list", "javascript:parent.right.location='" + ScriptMailGroupsName + "?act=listspam';", "img/ico_forum.gif")
     End Sub
 
     ''' <summary>
@@ -557,22 +557,22 @@ Public Class IXDEZOMainAdmClass
         Response.Write("<body bgcolor=""#4587D8"" leftmargin=0 topmargin=0 rightmargin=0 bottommargin=0 marginwidth=0 marginheight=0>")
         Response.Write("<br>")
 
-        Call DisplayButton1("150", "center", "Resource groups list", "javascript:parent.right.location='" + ScriptBookingName + "?act=listresourcesgroups';", "img/ico_forum.gif")
+        Call DisplayButton("150", "center", "Resource groups list", "javascript:parent.right.location='" + ScriptBookingName + "?act=listresourcesgroups';", "img/ico_forum.gif")
         Response.Write("<br>")
-        Call DisplayButton1("150", "center", "Resources list", "javascript:parent.right.location='" + ScriptBookingName + "?act=listresources';", "img/ico_forum.gif")
+        Call DisplayButton("150", "center", "Resources list", "javascript:parent.right.location='" + ScriptBookingName + "?act=listresources';", "img/ico_forum.gif")
         Response.Write("<br>")
-        Call DisplayButton1("150", "center", "Event groups list", "javascript:parent.right.location='" + ScriptBookingName + "?act=listeventsgroups';", "img/ico_forum.gif")
+        Call DisplayButton("150", "center", "Event groups list", "javascript:parent.right.location='" + ScriptBookingName + "?act=listeventsgroups';", "img/ico_forum.gif")
         Response.Write("<br>")
-        Call DisplayButton1("150", "center", "Events list", "javascript:parent.right.location='" + ScriptBookingName + "?act=listevents';", "img/ico_forum.gif")
+        Call DisplayButton("150", "center", "Events list", "javascript:parent.right.location='" + ScriptBookingName + "?act=listevents';", "img/ico_forum.gif")
         Response.Write("<br>")
 
-        Call DisplayButton1("150", "center", "New resource group", "javascript:parent.right.location='" + ScriptBookingName + "?act=newresourcegroup';", "img/ico_adduser.gif")
+        Call DisplayButton("150", "center", "New resource group", "javascript:parent.right.location='" + ScriptBookingName + "?act=newresourcegroup';", "img/ico_adduser.gif")
         Response.Write("<br>")
-        Call DisplayButton1("150", "center", "New resource", "javascript:parent.right.location='" + ScriptBookingName + "?act=newresource';", "img/ico_adduser.gif")
+        Call DisplayButton("150", "center", "New resource", "javascript:parent.right.location='" + ScriptBookingName + "?act=newresource';", "img/ico_adduser.gif")
         Response.Write("<br>")
-        Call DisplayButton1("150", "center", "New event group", "javascript:parent.right.location='" + ScriptBookingName + "?act=neweventgroup';", "img/ico_adduser.gif")
+        Call DisplayButton("150", "center", "New event group", "javascript:parent.right.location='" + ScriptBookingName + "?act=neweventgroup';", "img/ico_adduser.gif")
         Response.Write("<br>")
-        Call DisplayButton1("150", "center", "New event", "javascript:parent.right.location='" + ScriptBookingName + "?act=newevent';", "img/ico_adduser.gif")
+        Call DisplayButton("150", "center", "New event", "javascript:parent.right.location='" + ScriptBookingName + "?act=newevent';", "img/ico_adduser.gif")
 
     End Sub
 
@@ -594,14 +594,14 @@ Public Class IXDEZOMainAdmClass
         Response.Write("<body bgcolor=""#4587D8"" leftmargin=0 topmargin=0 rightmargin=0 bottommargin=0 marginwidth=0 marginheight=0>")
         Response.Write("<br>")
 
-        Call DisplayButton1("150", "center", "Category list", "javascript:parent.right.location='" + ScriptTicketsName + "?act=listcategories';", "img/ico_forum.gif")
+        Call DisplayButton("150", "center", "Category list", "javascript:parent.right.location='" + ScriptTicketsName + "?act=listcategories';", "img/ico_forum.gif")
         Response.Write("<br>")
-        Call DisplayButton1("150", "center", "New category", "javascript:parent.right.location='" + ScriptTicketsName + "?act=newcategory';", "img/ico_adduser.gif")
+        Call DisplayButton("150", "center", "New category", "javascript:parent.right.location='" + ScriptTicketsName + "?act=newcategory';", "img/ico_adduser.gif")
         Response.Write("<br>")
 
-        Call DisplayButton1("150", "center", "Prior list", "javascript:parent.right.location='" + ScriptTicketsName + "?act=listprior';", "img/ico_forum.gif")
+        Call DisplayButton("150", "center", "Prior list", "javascript:parent.right.location='" + ScriptTicketsName + "?act=listprior';", "img/ico_forum.gif")
         Response.Write("<br>")
-        Call DisplayButton1("150", "center", "New prior", "javascript:parent.right.location='" + ScriptTicketsName + "?act=newprior';", "img/ico_adduser.gif")
+        Call DisplayButton("150", "center", "New prior", "javascript:parent.right.location='" + ScriptTicketsName + "?act=newprior';", "img/ico_adduser.gif")
 
     End Sub
 
@@ -623,13 +623,13 @@ Public Class IXDEZOMainAdmClass
         Response.Write("<body bgcolor=""#4587D8"" leftmargin=0 topmargin=0 rightmargin=0 bottommargin=0 marginwidth=0 marginheight=0>")
         Response.Write("<br>")
 
-        Call DisplayButton1("150", "center", "Add News", "javascript:parent.right.location='" + ScriptNewsName + "?act=newnews';", "img/ico_forum.gif")
+        Call DisplayButton("150", "center", "Add News", "javascript:parent.right.location='" + ScriptNewsName + "?act=newnews';", "img/ico_forum.gif")
         Response.Write("<br>")
-        Call DisplayButton1("150", "center", "News list", "javascript:parent.right.location='" + ScriptNewsName + "?act=listnews';", "img/ico_forum.gif")
+        Call DisplayButton("150", "center", "News list", "javascript:parent.right.location='" + ScriptNewsName + "?act=listnews';", "img/ico_forum.gif")
         Response.Write("<br>")
-        Call DisplayButton1("150", "center", "News groups list", "javascript:parent.right.location='" + ScriptNewsName + "?act=listnewsgroups';", "img/ico_forum.gif")
+        Call DisplayButton("150", "center", "News groups list", "javascript:parent.right.location='" + ScriptNewsName + "?act=listnewsgroups';", "img/ico_forum.gif")
         Response.Write("<br>")
-        Call DisplayButton1("150", "center", "Add category", "javascript:parent.right.location='" + ScriptNewsName + "?act=newnewsgroup';", "img/ico_adduser.gif")
+        Call DisplayButton("150", "center", "Add category", "javascript:parent.right.location='" + ScriptNewsName + "?act=newnewsgroup';", "img/ico_adduser.gif")
     End Sub
 
     ''' <summary>
@@ -650,11 +650,11 @@ Public Class IXDEZOMainAdmClass
         Response.Write("<body bgcolor=""#4587D8"" leftmargin=0 topmargin=0 rightmargin=0 bottommargin=0 marginwidth=0 marginheight=0>")
         Response.Write("<br>")
 
-        Call DisplayButton1("150", "center", "Employees", "javascript:parent.right.location='" + ScriptConfigsName + "?act=listconfigsemployees';", "img/ico_forum.gif")
+        Call DisplayButton("150", "center", "Employees", "javascript:parent.right.location='" + ScriptConfigsName + "?act=listconfigsemployees';", "img/ico_forum.gif")
         Response.Write("<br>")
-        Call DisplayButton1("150", "center", "Company work hours", "javascript:parent.right.location='" + ScriptConfigsName + "?act=listconfigscompany';", "img/ico_forum.gif")
+        Call DisplayButton("150", "center", "Company work hours", "javascript:parent.right.location='" + ScriptConfigsName + "?act=listconfigscompany';", "img/ico_forum.gif")
         Response.Write("<br>")
-        Call DisplayButton1("150", "center", "View of site", "javascript:parent.right.location='" + ScriptConfigsName + "?act=listconfigsdesign';", "img/ico_forum.gif")
+        Call DisplayButton("150", "center", "View of site", "javascript:parent.right.location='" + ScriptConfigsName + "?act=listconfigsdesign';", "img/ico_forum.gif")
 
     End Sub
 
@@ -676,9 +676,9 @@ Public Class IXDEZOMainAdmClass
         Response.Write("<body bgcolor=""#4587D8"" leftmargin=0 topmargin=0 rightmargin=0 bottommargin=0 marginwidth=0 marginheight=0>")
         Response.Write("<br>")
 
-        Call DisplayButton1("150", "center", "Menu items", "javascript:parent.right.location='" + ScriptConfigMenuName + "?act=listmenu';", "img/ico_forum.gif")
+        Call DisplayButton("150", "center", "Menu items", "javascript:parent.right.location='" + ScriptConfigMenuName + "?act=listmenu';", "img/ico_forum.gif")
         Response.Write("<br>")
-        Call DisplayButton1("150", "center", "Add menu item", "javascript:parent.right.location='" + ScriptConfigMenuName + "?act=newmenu';", "img/ico_adduser.gif")
+        Call DisplayButton("150", "center", "Add menu item", "javascript:parent.right.location='" + ScriptConfigMenuName + "?act=newmenu';", "img/ico_adduser.gif")
 
     End Sub
 

@@ -25,7 +25,7 @@ Public Class IxdezoConfigsClass
 
         Dim pAct1 As String = ""
         If Not IsNothing(Request("act")) Then
-            pAct1 = Request("act").ToString()
+            pAct1 = Request("act")
         End If
 
         cn1 = New OleDbConnection(myConn1)

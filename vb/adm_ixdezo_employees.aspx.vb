@@ -50,7 +50,7 @@ Public Class IXDEZOEmployeesAdmClass
         Dim pID1 As Integer
         'test Request parameters
         If Not IsNothing(Request("act")) Then
-            pAct1 = Request("act").ToString()
+            pAct1 = Request("act")
         Else
             pAct1 = ""
         End If
@@ -499,18 +499,18 @@ Public Class IXDEZOEmployeesAdmClass
         Dim IDDepartment As Integer
         Dim UEmail, FName, LName As String
         If Not IsNothing(Request("empl_lname")) Then
-            LName = Request("empl_lname").ToString()
+            LName = Request("empl_lname")
         Else
             LName = ""
         End If
         If Not IsNothing(Request("empl_fname")) Then
-            FName = Request("empl_fname").ToString()
+            FName = Request("empl_fname")
         Else
             FName = ""
         End If
         Dim MName As String
         If Not IsNothing(Request("empl_mname")) Then
-            MName = Request("empl_mname").ToString()
+            MName = Request("empl_mname")
         Else
             MName = ""
         End If
@@ -557,27 +557,27 @@ Public Class IXDEZOEmployeesAdmClass
             LMID = 0
         End If
         If Not IsNothing(Request("empl_tabno")) Then
-            UTabNumber = Request("empl_tabno").ToString()
+            UTabNumber = Request("empl_tabno")
         Else
             UTabNumber = ""
         End If
         If Not IsNothing(Request("empl_email")) Then
-            UEmail = Request("empl_email").ToString()
+            UEmail = Request("empl_email")
         Else
             UEmail = ""
         End If
         If Not IsNothing(Request("empl_position")) Then
-            UPosition = Request("empl_position").ToString()
+            UPosition = Request("empl_position")
         Else
             UPosition = ""
         End If
         If Not IsNothing(Request("empl_phone")) Then
-            UPhone = Request("empl_phone").ToString()
+            UPhone = Request("empl_phone")
         Else
             UPhone = ""
         End If
         If Not IsNothing(Request("empl_winlogin")) Then
-            UWinLogin = Request("empl_winlogin").ToString()
+            UWinLogin = Request("empl_winlogin")
         Else
             UWinLogin = ""
         End If
@@ -910,7 +910,7 @@ Public Class IXDEZOEmployeesAdmClass
         Dim StatusName As String
 
         If Not IsNothing(Request("statusname")) Then
-            StatusName = Request("statusname").ToString()
+            StatusName = Request("statusname")
         Else
             StatusName = ""
         End If
@@ -1074,7 +1074,7 @@ Public Class IXDEZOEmployeesAdmClass
         Dim LocationName As String
 
         If Not IsNothing(Request("locationname")) Then
-            LocationName = Request("locationname").ToString()
+            LocationName = Request("locationname")
         Else
             LocationName = ""
         End If
@@ -1238,7 +1238,7 @@ Public Class IXDEZOEmployeesAdmClass
         Dim DeptName As String
 
         If Not IsNothing(Request("deptname")) Then
-            DeptName = Request("deptname").ToString()
+            DeptName = Request("deptname")
         Else
             DeptName = ""
         End If

@@ -41,7 +41,7 @@ Public Class IXDEZOMailGroupsAdmClass
         Dim ACT As String
 
         If Not (IsNothing(Request.Item("act"))) Then
-            ACT = Request.Item("act").ToString
+            ACT = Request.Item("act")
         Else
             ACT = ""
         End If
@@ -368,13 +368,13 @@ Public Class IXDEZOMailGroupsAdmClass
         Dim myMailGroupDescription, myMailGroupname As String
 
         If Not (IsNothing(Request.Item("mailgroupname"))) Then
-            myMailGroupname = Request.Item("mailgroupname").ToString
+            myMailGroupname = Request.Item("mailgroupname")
         Else
             myMailGroupname = ""
         End If
 
         If Not (IsNothing(Request.Item("mailgroupdescription"))) Then
-            myMailGroupDescription = Request.Item("mailgroupdescription").ToString
+            myMailGroupDescription = Request.Item("mailgroupdescription")
         Else
             myMailGroupDescription = ""
         End If
@@ -827,13 +827,13 @@ Public Class IXDEZOMailGroupsAdmClass
         Dim bIsMailGroup As Boolean
 
         If Not (IsNothing(Request.Item("spamsubject"))) Then
-            mySpamSubject = Request.Item("spamsubject").ToString
+            mySpamSubject = Request.Item("spamsubject")
         Else
             mySpamSubject = ""
         End If
 
         If Not (IsNothing(Request.Item("spambody"))) Then
-            mySpamBody = Request.Item("spambody").ToString
+            mySpamBody = Request.Item("spambody")
         Else
             mySpamBody = ""
         End If

@@ -29,7 +29,7 @@ Public Class IXDEZOMenuAdmClass
         Dim strID, strParentID As Integer
 
         If Not IsNothing(Request("act")) Then
-            TypeAction = Request("act").ToString
+            TypeAction = Request("act")
         Else
             TypeAction = ""
         End If
@@ -694,19 +694,19 @@ Public Class IXDEZOMenuAdmClass
         End If
 
         If Not IsNothing(Request("menuname")) Then
-            strItemname = Request("menuname").ToString
+            strItemname = Request("menuname")
         Else
             strItemname = ""
         End If
 
         If Not IsNothing(Request("menu_url")) Then
-            strItemurl = Request("menu_url").ToString
+            strItemurl = Request("menu_url")
         Else
             strItemurl = ""
         End If
 
         If Not IsNothing(Request("menuisvisible")) Then
-            If Request("menuisvisible").ToString = "on" Then
+            If Request("menuisvisible") = "on" Then
                 strIsvisible = True
             End If
         Else
@@ -714,7 +714,7 @@ Public Class IXDEZOMenuAdmClass
         End If
 
         If Not IsNothing(Request("menuisdisabled")) Then
-            If Request("menuisdisabled").ToString = "on" Then
+            If Request("menuisdisabled") = "on" Then
                 strIsdisable = True
             End If
         Else

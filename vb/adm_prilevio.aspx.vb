@@ -30,7 +30,7 @@ Public Class PrileVioAdmClass
         Dim parentid As Integer
 
         If Not IsNothing(Request("act")) Then
-            act = Request("act").ToString
+            act = Request("act")
         Else
             act = ""
         End If
@@ -719,19 +719,19 @@ Public Class PrileVioAdmClass
         End If
 
         If Not IsNothing(Request("categoryname")) Then
-            categoryname = Request("categoryname").ToString
+            categoryname = Request("categoryname")
         Else
             categoryname = ""
         End If
 
         If Not IsNothing(Request("categorydescription")) Then
-            categorydescription = Request("categorydescription").ToString
+            categorydescription = Request("categorydescription")
         Else
             categorydescription = ""
         End If
 
         If Not IsNothing(Request("categoryisvisible")) Then
-            If Request("categoryisvisible").ToString = "on" Then
+            If Request("categoryisvisible") = "on" Then
                 categoryisvisible = True
             End If
         Else
@@ -1065,19 +1065,19 @@ Public Class PrileVioAdmClass
         priorcolor = ""
 
         If Not IsNothing(Request("priorname")) Then
-            priorname = Request("priorname").ToString
+            priorname = Request("priorname")
         Else
             priorname = ""
         End If
 
         If Not IsNothing(Request("priordescription")) Then
-            priordescription = Request("priordescription").ToString
+            priordescription = Request("priordescription")
         Else
             priordescription = ""
         End If
 
         If Not IsNothing(Request("priorcolor")) Then
-            priorcolor = Request("priorcolor").ToString
+            priorcolor = Request("priorcolor")
         Else
             priorcolor = ""
         End If

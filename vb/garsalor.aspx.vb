@@ -44,7 +44,7 @@ Public Class GarsaLorClass
 		' Request searches the query string, form, cookies and server variables; when act is
 		' absent, action becomes an empty string and falls through to the main page below.
 		If Not IsNothing(Request("act")) Then
-			action = Request("act").ToString()
+			action = Request("act")
 		Else
 			action = ""
 		End If

@@ -15,7 +15,7 @@ Public Class ZalleRixClass
     Dim reader1 As OleDbDataReader
     Dim reader2 As OleDbDataReader
     Dim myConn1, myConn2 As String
-    Dim tempStr1, tempStr2 As String
+    Dim TreeClientData, TreeNodesHtml As String
     Dim crPattern1 As Regex
     Dim ScriptSelfName As String = "zallerix.aspx"
 
@@ -23,19 +23,19 @@ Public Class ZalleRixClass
         myConn1 = System.Configuration.ConfigurationSettings.AppSettings.Item("ConnectionString")
         myConn2 = myConn1
 
-        Dim tmpAct As String
+        Dim Act As String
         If Not IsNothing(Request("act")) Then
-            tmpAct = Request("act").ToString
+            Act = Request("act")
         Else
-            tmpAct = ""
+            Act = ""
         End If
 
-        Dim tmpID As Integer
+        Dim EmployeeID As Integer
         If Not IsNothing(Request("id")) Then
-            tmpID = Integer.Parse(Request("id"))
-            If tmpID < 0 Then tmpID = 0
+            EmployeeID = Integer.Parse(Request("id"))
+            If EmployeeID < 0 Then EmployeeID = 0
         Else
-            tmpID = 0
+            EmployeeID = 0
         End If
 
         Dim rtvID = Request("rtvID")
@@ -46,7 +46,7 @@ Public Class ZalleRixClass
         Dim rtnText = Request("rtnText")
         Dim rtnValue = Request("rtnValue")
 
-        If tmpAct = "treemenu" Then
+        If Act = "treemenu" Then
             cn1 = New OleDbConnection(myConn1)
             cn1.Open()
             myQuery1 = "SELECT chairmanid FROM tbl_configs"
@@ -67,16 +67,16 @@ Public Class ZalleRixClass
             PrintHeaderPage()
             PrintLeftFramePage()
 
-        ElseIf tmpAct = "loadnode" Then
-            LoadFromEmployees1(rtvID, rtnID, rtnLevel, rtnRealID, rtnParentPosition, rtnText, rtnValue)
+        ElseIf Act = "loadnode" Then
+            LoadSubordinates(rtvID, rtnID, rtnLevel, rtnRealID, rtnParentPosition, rtnText, rtnValue)
 
-        ElseIf tmpAct = "userinfopage" Then
-            UserInfoPage(tmpID)
+        ElseIf Act = "userinfopage" Then
+            UserInfoPage(EmployeeID)
 
-        ElseIf tmpAct = "editphoto" Then
+        ElseIf Act = "editphoto" Then
             DisplayEditPhotoForm()
 
-        ElseIf tmpAct = "submitnewphoto" Then
+        ElseIf Act = "submitnewphoto" Then
             SubmitNewPhoto()
 
         Else
@@ -97,29 +97,29 @@ Public Class ZalleRixClass
         reader1 = cmd1.ExecuteReader()
         If reader1.HasRows = True Then
             While reader1.Read()
-                tempStr2 &= "<div id=""" & rtnID & "_" & cnt & """>" & vbCrLf
-                tempStr2 &= "<img id=""" & rtnID & "_" & cnt & "c"" r=""14"" rtsign=""T"" style=""cursor:hand;"" />" & vbCrLf
-                tempStr2 &= "<span class=""TreeNode"" rtn=""1"" OnClick=""parent.mainFrame.location='?act=userinfopage&id=" & reader1("id") & "';"">" & Replace(reader1("eposition"), "'", "&#39;") & ": " & reader1("fname") & " " & reader1("lname") & "</span>" & vbCrLf
-                tempStr2 &= "</div>" & vbCrLf & vbCrLf
+                TreeNodesHtml &= "<div id=""" & rtnID & "_" & cnt & """>" & vbCrLf
+                TreeNodesHtml &= "<img id=""" & rtnID & "_" & cnt & "c"" r=""14"" rtsign=""T"" style=""cursor:hand;"" />" & vbCrLf
+                TreeNodesHtml &= "<span class=""TreeNode"" rtn=""1"" OnClick=""parent.mainFrame.location='?act=userinfopage&id=" & reader1("id") & "';"">" & Replace(reader1("eposition"), "'", "&#39;") & ": " & reader1("fname") & " " & reader1("lname") & "</span>" & vbCrLf
+                TreeNodesHtml &= "</div>" & vbCrLf & vbCrLf
 
-                tempStr1 &= "['" & rtnID & "_" & cnt & "','" & Replace(reader1("eposition"), "'", "&#39;") & ": " & reader1("fname") & " " & reader1("lname") & "','" & reader1("id") & "','',14,13,0,0,0,0,1,0,'','','',false," & cnt & ",0,1,1,2,'','',0,'" & reader1("id") & "',0,1],"
+                TreeClientData &= "['" & rtnID & "_" & cnt & "','" & Replace(reader1("eposition"), "'", "&#39;") & ": " & reader1("fname") & " " & reader1("lname") & "','" & reader1("id") & "','',14,13,0,0,0,0,1,0,'','','',false," & cnt & ",0,1,1,2,'','',0,'" & reader1("id") & "',0,1],"
 
                 cnt = cnt + 1
             End While
             crPattern1 = New Regex(",", RegexOptions.RightToLeft Or RegexOptions.Multiline)
-            tempStr1 = crPattern1.Replace(tempStr1, "", 1)
-            tempStr1 = "var " & rtnID & "ClientData = [" & tempStr1 & "];"
+            TreeClientData = crPattern1.Replace(TreeClientData, "", 1)
+            TreeClientData = "var " & rtnID & "ClientData = [" & TreeClientData & "];"
         End If
         reader1.Close()
         cn1.Close()
 
     End Sub
 
-    Sub LoadFromEmployees1(ByVal rtvID As String, ByVal rtnID As String, ByVal rtnLevel As String, ByVal rtnRealID As String, ByVal rtnParentPosition As String, ByVal rtnText As String, ByVal rtnValue As String)
+    Sub LoadSubordinates(ByVal rtvID As String, ByVal rtnID As String, ByVal rtnLevel As String, ByVal rtnRealID As String, ByVal rtnParentPosition As String, ByVal rtnText As String, ByVal rtnValue As String)
 
         Dim cnt As Integer = 0
         Dim j As Integer
-        Dim ImageVal As Boolean = False
+        Dim HasSubordinates As Boolean = False
 
         If Not Regex.IsMatch(If(rtnID, ""), "\A[A-Za-z0-9_]*\z") Then
             Exit Sub
@@ -135,10 +135,10 @@ Public Class ZalleRixClass
         reader1 = cmd1.ExecuteReader()
         If reader1.HasRows = True Then
 
-            tempStr2 &= "<div style='display:block' id=G" & rtnID & ">"
+            TreeNodesHtml &= "<div style='display:block' id=G" & rtnID & ">"
 
             While reader1.Read()
-                ImageVal = False
+                HasSubordinates = False
 
                 If Integer.Parse(reader1("id")) > 0 Then
                     myQuery2 = "SELECT fname, lname FROM tbl_employers WHERE linemanagerid=" & reader1("id")
@@ -146,59 +146,59 @@ Public Class ZalleRixClass
                     reader2 = cmd2.ExecuteReader()
                     If reader2.HasRows() = True Then
 
-                        ImageVal = True
+                        HasSubordinates = True
 
                     End If
                     reader2.Close()
                 End If
 
-                tempStr2 &= "<div id=""" & rtnID & "_" & cnt & """>"
+                TreeNodesHtml &= "<div id=""" & rtnID & "_" & cnt & """>"
 
-                tempStr2 &= "<img src=""img/structure/WhiteSpace.gif"" align=""absmiddle"" />"
+                TreeNodesHtml &= "<img src=""img/structure/WhiteSpace.gif"" align=""absmiddle"" />"
                 For j = 1 To CInt(rtnLevel)
-                    tempStr2 &= "<img src=""img/structure/MiddleLine.gif"" align=""absmiddle"" />"
+                    TreeNodesHtml &= "<img src=""img/structure/MiddleLine.gif"" align=""absmiddle"" />"
                 Next
-                tempStr2 &= "<img src="""
-                If ImageVal = True Then
-                    tempStr2 &= "img/structure/MiddlePlus.gif"
+                TreeNodesHtml &= "<img src="""
+                If HasSubordinates = True Then
+                    TreeNodesHtml &= "img/structure/MiddlePlus.gif"
                 Else
-                    tempStr2 &= "img/structure/MiddleCrossLine.gif"
+                    TreeNodesHtml &= "img/structure/MiddleCrossLine.gif"
                 End If
-                tempStr2 &= """ id=""" & rtnID & "_" & cnt & "c"" align=""absmiddle"" rtsign=""T"""
-                If ImageVal = True Then
-                    tempStr2 &= " style=""cursor:hand;"""
+                TreeNodesHtml &= """ id=""" & rtnID & "_" & cnt & "c"" align=""absmiddle"" rtsign=""T"""
+                If HasSubordinates = True Then
+                    TreeNodesHtml &= " style=""cursor:hand;"""
                 End If
-                tempStr2 &= " />"
+                TreeNodesHtml &= " />"
 
-                tempStr2 &= "<span class=""TreeNode"" rtn=""1"" OnClick=""parent.mainFrame.location='?act=userinfopage&id=" & reader1("id") & "';"">" & Replace(reader1("eposition"), "'", "&#39;") & ": " & Replace(reader1("fname"), "'", "&#39;") & " " & Replace(reader1("lname"), "'", "&#39;") & "</span>"
-                tempStr2 &= "</div>"
+                TreeNodesHtml &= "<span class=""TreeNode"" rtn=""1"" OnClick=""parent.mainFrame.location='?act=userinfopage&id=" & reader1("id") & "';"">" & Replace(reader1("eposition"), "'", "&#39;") & ": " & Replace(reader1("fname"), "'", "&#39;") & " " & Replace(reader1("lname"), "'", "&#39;") & "</span>"
+                TreeNodesHtml &= "</div>"
 
-                tempStr1 &= "['" & rtnID & "_" & cnt & "','" & Replace(reader1("eposition"), "'", "&#39;") & ": " & Replace(reader1("fname"), "'", "&#39;") & " " & Replace(reader1("lname"), "'", "&#39;") & "','','',6,5,0,0,0,0,1,0,'','','',false," & cnt & ",0,1,1,"
-                If ImageVal = True Then
-                    tempStr1 &= "2"
+                TreeClientData &= "['" & rtnID & "_" & cnt & "','" & Replace(reader1("eposition"), "'", "&#39;") & ": " & Replace(reader1("fname"), "'", "&#39;") & " " & Replace(reader1("lname"), "'", "&#39;") & "','','',6,5,0,0,0,0,1,0,'','','',false," & cnt & ",0,1,1,"
+                If HasSubordinates = True Then
+                    TreeClientData &= "2"
                 Else
-                    tempStr1 &= "0"
+                    TreeClientData &= "0"
                 End If
 
-                tempStr1 &= ",'',''," & CDbl(rtnLevel) + 1 & ",'" & reader1("id") & "',1,1],"
+                TreeClientData &= ",'',''," & CDbl(rtnLevel) + 1 & ",'" & reader1("id") & "',1,1],"
 
                 cnt = cnt + 1
             End While
-            tempStr2 &= "</div>"
+            TreeNodesHtml &= "</div>"
 
-            If ImageVal = True Then
+            If HasSubordinates = True Then
                 crPattern1 = New Regex("MiddlePlus.gif", RegexOptions.RightToLeft Or RegexOptions.Multiline)
-                tempStr2 = crPattern1.Replace(tempStr2, "BottomPlus.gif", 1)
+                TreeNodesHtml = crPattern1.Replace(TreeNodesHtml, "BottomPlus.gif", 1)
             Else
                 crPattern1 = New Regex("MiddleCrossLine.gif", RegexOptions.RightToLeft Or RegexOptions.Multiline)
-                tempStr2 = crPattern1.Replace(tempStr2, "BottomLine.gif", 1)
+                TreeNodesHtml = crPattern1.Replace(TreeNodesHtml, "BottomLine.gif", 1)
             End If
 
             crPattern1 = New Regex(",", RegexOptions.RightToLeft Or RegexOptions.Multiline)
-            tempStr1 = crPattern1.Replace(tempStr1, "", 1)
-            tempStr1 = "var " & rtnID & "ClientData = [" & tempStr1 & "];"
+            TreeClientData = crPattern1.Replace(TreeClientData, "", 1)
+            TreeClientData = "var " & rtnID & "ClientData = [" & TreeClientData & "];"
 
-            Response.Write(tempStr1.Length & "," & tempStr1 & tempStr2)
+            Response.Write(TreeClientData.Length & "," & TreeClientData & TreeNodesHtml)
         End If
         reader1.Close()
         cn1.Close()
@@ -216,18 +216,18 @@ Public Class ZalleRixClass
         Response.Write("<tr valign=middle><td valign=middle>" & vbCrLf)
         Response.Write("</td></tr></table>" & vbCrLf)
 
-        DisplyaRadTreeView_ClientJS()
+        DisplayRadTreeView_ClientJS()
         Response.Write("<script language='javascript'>" & vbCrLf)
         Response.Write("var RadTree1ImageData = ['img/structure/BottomLine.gif','img/structure/BottomMinus.gif','img/structure/BottomPlus.gif','img/structure/MiddleCrossLine.gif','img/structure/MiddleLine.gif','img/structure/MiddleMinus.gif','img/structure/MiddlePlus.gif','img/structure/SingleMinus.gif','img/structure/SinglePlus.gif','img/structure/TopLine.gif','img/structure/TopMinus.gif','img/structure/TopPlus.gif','img/structure/WhiteSpace.gif','img/structure/MainMinus.gif','img/structure/MainPlus.gif','img/structure/menu_folder_open.gif','img/structure/menu_folder_closed.gif'];" & vbCrLf)
         Response.Write("</script>" & vbCrLf & vbCrLf)
 
         Response.Write("<script language='javascript'>" & vbCrLf & vbCrLf)
-        Response.Write(tempStr1)
+        Response.Write(TreeClientData)
         Response.Write("</script>" & vbCrLf & vbCrLf)
 
         Response.Write("<DIV id=""RadTree1Div"" onmouseout=""rtvDispatcher('RadTree1','mout',event)"" ondblclick=""rtvDispatcher('RadTree1','mdclick',event)"" onclick=""rtvDispatcher('RadTree1','mclick',event)"" onmouseover=""rtvDispatcher('RadTree1','mover',event)"" onkeydown=""rtvDispatcher('RadTree1','keydown',event)"" oncontextmenu=""rtvDispatcher('RadTree1','context',event)"" onfocus=""rtvDispatcher('RadTree1','focus',event)"" onscroll=""rtvDispatcher('RadTree1','scroll',event)"" onselectstart=""return false;"">" & vbCrLf)
         Response.Write("<NOBR>" & vbCrLf)
-        Response.Write(tempStr2)
+        Response.Write(TreeNodesHtml)
         Response.Write("</NOBR>" & vbCrLf)
         Response.Write("</DIV>" & vbCrLf & vbCrLf)
 
@@ -454,7 +454,7 @@ Public Class ZalleRixClass
 
     End Sub
 
-    Sub DisplyaRadTreeView_ClientJS()
+    Sub DisplayRadTreeView_ClientJS()
         Response.Write("<script language=""javascript"">")
         Response.Write("var rtvo05 = false;" & vbCrLf)
         Response.Write("var rtvT6l = false;" & vbCrLf)

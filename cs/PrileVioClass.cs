@@ -10,7 +10,6 @@ using System.Web.UI;
 using System.Web.UI.WebControls;
 using System.Web.UI.HtmlControls;
 using Microsoft.VisualBasic;
-using Microsoft.VisualBasic.CompilerServices;
 using System.Text;
 using System.Text.RegularExpressions;
 
@@ -56,7 +55,7 @@ public class PrileVioClass : System.Web.UI.Page
         myConn4 = myConn1;
 
         string Act;
-        if (Information.IsNothing(Request["act"]))
+        if (Request["act"] == null)
         {
             Act = "";
         }
@@ -66,7 +65,7 @@ public class PrileVioClass : System.Web.UI.Page
         }
 
         int ID;
-        if (Information.IsNothing(Request["id"]))
+        if (Request["id"] == null)
         {
             ID = 0;
         }
@@ -78,13 +77,13 @@ public class PrileVioClass : System.Web.UI.Page
         }
 
         string Redirect = "";
-        if (Information.IsNothing(Request["redirect"]) == false)
+        if (Request["redirect"] != null)
         {
             Redirect = Request["redirect"];
         }
 
         string AssignedTo;
-        if (Information.IsNothing(Request["assignedto"]))
+        if (Request["assignedto"] == null)
         {
             AssignedTo = "";
         }
@@ -94,7 +93,7 @@ public class PrileVioClass : System.Web.UI.Page
         }
 
         string ActForTickets;
-        if (Information.IsNothing(Request["actfortickets"]))
+        if (Request["actfortickets"] == null)
         {
             ActForTickets = "";
         }
@@ -104,7 +103,7 @@ public class PrileVioClass : System.Web.UI.Page
         }
 
         int SelectedCategoryFromTree;
-        if (Information.IsNothing(Request["categoryid"]))
+        if (Request["categoryid"] == null)
         {
             SelectedCategoryFromTree = 0;
         }
@@ -116,7 +115,7 @@ public class PrileVioClass : System.Web.UI.Page
         }
 
         int SelectedTicketID;
-        if (Information.IsNothing(Request["idforticket"]))
+        if (Request["idforticket"] == null)
         {
             SelectedTicketID = 0;
         }
@@ -308,11 +307,11 @@ public class PrileVioClass : System.Web.UI.Page
         TicketLastEditedBy = "";
         TicketLastEditedByLogin = "";
         TicketPriorityLevel = 0;
-        TicketDateCreated = DateAndTime.Now;
-        TicketDateUpdate = DateAndTime.Now;
-        TicketDateClosed = DateAndTime.Now;
-        TicketDateRedline = DateAndTime.Now;
-        TicketDateRemind = DateAndTime.Now;
+        TicketDateCreated = DateTime.Now;
+        TicketDateUpdate = DateTime.Now;
+        TicketDateClosed = DateTime.Now;
+        TicketDateRedline = DateTime.Now;
+        TicketDateRemind = DateTime.Now;
         CategoryTree = "";
 
         cn1 = new OleDbConnection(myConn1);
@@ -353,7 +352,7 @@ public class PrileVioClass : System.Web.UI.Page
             if (reader1.IsDBNull(10) == false)
                 TicketLastEditedByLogin = reader1.GetString(10);
             if (reader1.IsDBNull(11) == false)
-                TicketPriorityLevel = (int)(reader1.GetInt32(11));
+                TicketPriorityLevel = reader1.GetInt32(11);
             if (reader1.IsDBNull(12) == false)
                 TicketOpenBy = reader1.GetString(12);
             if (reader1.IsDBNull(13) == false)
@@ -437,11 +436,11 @@ public class PrileVioClass : System.Web.UI.Page
             {
                 while (reader1.Read())
                 {
-                    WorkTime[i, 0] = (int)(reader1.GetInt32(0));
-                    WorkTime[i, 1] = (int)(reader1.GetInt32(1));
-                    WorkTime[i, 2] = (int)(reader1.GetInt32(2));
-                    WorkTime[i, 3] = (int)(reader1.GetInt32(3));
-                    WorkTime[i, 4] = (int)(reader1.GetInt32(4));
+                    WorkTime[i, 0] = reader1.GetInt32(0);
+                    WorkTime[i, 1] = reader1.GetInt32(1);
+                    WorkTime[i, 2] = reader1.GetInt32(2);
+                    WorkTime[i, 3] = reader1.GetInt32(3);
+                    WorkTime[i, 4] = reader1.GetInt32(4);
                     if (reader1.GetBoolean(5) == true)
                         WorkTime[i, 5] = 1;
                     else
@@ -480,7 +479,7 @@ public class PrileVioClass : System.Web.UI.Page
                     }
                 }
             }
-            RedLine = RedLine.AddMinutes((int)(Minutes));
+            RedLine = RedLine.AddMinutes(Minutes);
             int CurrentMinuteInHour;
             CurrentMinuteInHour = (int)Math.Round(TicketDateCreated.Minute - Math.Round(TicketDateCreated.Minute / 100D, 1) * 100D);
             TicketDateRedline = RedLine.AddMinutes(Convert.ToDouble(0 - CurrentMinuteInHour));
@@ -899,7 +898,7 @@ public class PrileVioClass : System.Web.UI.Page
             {
                 reader1.Read();
                 CurrentID = reader1.GetInt32(1);
-                ids = (int[])Utils.CopyArray(ids, new int[i + 1]);
+                Array.Resize(ref ids, i + 1);
                 ids[i] = CurrentID;
                 i += 1;
             }
@@ -923,7 +922,7 @@ public class PrileVioClass : System.Web.UI.Page
 
         string CategoryTree = "";
 
-        myQuery1 = "SELECT COUNT(*) FROM tbl_tickets_categories a WHERE isdeleted=FALSE AND parentid=" + Convert.ToString(ids[(int)Information.UBound(ids, 1)]);
+        myQuery1 = "SELECT COUNT(*) FROM tbl_tickets_categories a WHERE isdeleted=FALSE AND parentid=" + Convert.ToString(ids[Information.UBound(ids, 1)]);
 
         cmd1 = new OleDbCommand(myQuery1, cn1);
         reader1 = cmd1.ExecuteReader();
@@ -932,7 +931,7 @@ public class PrileVioClass : System.Web.UI.Page
         RowsCount = reader1.GetInt32(0);
         reader1.Close();
 
-        myQuery1 = "SELECT id, cname, (SELECT COUNT(*) FROM tbl_tickets_categories b WHERE b.isdeleted=FALSE AND b.parentid=a.id) FROM tbl_tickets_categories a WHERE a.isdeleted=FALSE AND a.parentid=" + Convert.ToString(ids[(int)Information.UBound(ids, 1)]);
+        myQuery1 = "SELECT id, cname, (SELECT COUNT(*) FROM tbl_tickets_categories b WHERE b.isdeleted=FALSE AND b.parentid=a.id) FROM tbl_tickets_categories a WHERE a.isdeleted=FALSE AND a.parentid=" + Convert.ToString(ids[Information.UBound(ids, 1)]);
 
         cmd1 = new OleDbCommand(myQuery1, cn1);
         reader1 = cmd1.ExecuteReader();
@@ -1198,7 +1197,7 @@ public class PrileVioClass : System.Web.UI.Page
 
         //================ извлекаем данные результатов ========================
         // категория
-        if (Information.IsNothing(Request["ticket_category"]))
+        if (Request["ticket_category"] == null)
         {
             TicketCategory = "";
         }
@@ -1208,7 +1207,7 @@ public class PrileVioClass : System.Web.UI.Page
         }
 
         // текущий статус
-        if (Information.IsNothing(Request["ticket_status"]))
+        if (Request["ticket_status"] == null)
         {
             TicketStatus = "";
         }
@@ -1218,7 +1217,7 @@ public class PrileVioClass : System.Web.UI.Page
         }
 
         // проблема
-        if (Information.IsNothing(Request["ticket_problem"]))
+        if (Request["ticket_problem"] == null)
         {
             TicketProblem = "";
         }
@@ -1229,7 +1228,7 @@ public class PrileVioClass : System.Web.UI.Page
         TicketProblem = SpecCharReplace.Replace(TicketProblem, "&#039;");
 
         // действие
-        if (Information.IsNothing(Request["ticket_current_action"]))
+        if (Request["ticket_current_action"] == null)
         {
             TicketAction = "";
         }
@@ -1240,7 +1239,7 @@ public class PrileVioClass : System.Web.UI.Page
         TicketAction = SpecCharReplace.Replace(TicketAction, "&#039;");
 
         // Дата напоминания
-        if (Information.IsNothing(Request["ticket_day_remind"]))
+        if (Request["ticket_day_remind"] == null)
         {
             DayRemind = 0;
         }
@@ -1251,7 +1250,7 @@ public class PrileVioClass : System.Web.UI.Page
                 DayRemind = 0;
         }
 
-        if (Information.IsNothing(Request["ticket_month_remind"]))
+        if (Request["ticket_month_remind"] == null)
         {
             MonthRemind = 0;
         }
@@ -1262,7 +1261,7 @@ public class PrileVioClass : System.Web.UI.Page
                 MonthRemind = 0;
         }
 
-        if (Information.IsNothing(Request["ticket_year_remind"]))
+        if (Request["ticket_year_remind"] == null)
         {
             YearRemind = 0;
         }
@@ -1274,7 +1273,7 @@ public class PrileVioClass : System.Web.UI.Page
         }
 
         // дата redline
-        if (Information.IsNothing(Request["ticket_day_redline"]))
+        if (Request["ticket_day_redline"] == null)
         {
             DayRedline = 0;
         }
@@ -1285,7 +1284,7 @@ public class PrileVioClass : System.Web.UI.Page
                 DayRedline = 0;
         }
 
-        if (Information.IsNothing(Request["ticket_month_redline"]))
+        if (Request["ticket_month_redline"] == null)
         {
             MonthRedline = 0;
         }
@@ -1296,7 +1295,7 @@ public class PrileVioClass : System.Web.UI.Page
                 MonthRedline = 0;
         }
 
-        if (Information.IsNothing(Request["ticket_year_redline"]))
+        if (Request["ticket_year_redline"] == null)
         {
             YearRedline = 0;
         }
@@ -1307,7 +1306,7 @@ public class PrileVioClass : System.Web.UI.Page
                 YearRedline = 0;
         }
 
-        if (Information.IsNothing(Request["ticket_hour_redline"]))
+        if (Request["ticket_hour_redline"] == null)
         {
             HourRedline = 0;
         }
@@ -1318,7 +1317,7 @@ public class PrileVioClass : System.Web.UI.Page
                 HourRedline = 0;
         }
 
-        if (Information.IsNothing(Request["ticket_minute_redline"]))
+        if (Request["ticket_minute_redline"] == null)
         {
             MinuteRedline = 0;
         }
@@ -1336,7 +1335,7 @@ public class PrileVioClass : System.Web.UI.Page
         TicketDateRedline = "#" + Convert.ToString(DayRedline) + "-" + MonthNamesShot[MonthRedline] + "-" + Convert.ToString(YearRedline) + " " + Convert.ToString(HourRedline) + ":" + Convert.ToString(MinuteRedline) + "#";
 
         // Имя пользователя, создавшего тикет
-        if (Information.IsNothing(Request["user_login"]))
+        if (Request["user_login"] == null)
         {
             TicketBy = "";
         }
@@ -1346,7 +1345,7 @@ public class PrileVioClass : System.Web.UI.Page
         }
 
         // Ответственный
-        if (Information.IsNothing(Request["assigned_to_login"]))
+        if (Request["assigned_to_login"] == null)
         {
             TicketAssignTo = "";
         }
@@ -1356,7 +1355,7 @@ public class PrileVioClass : System.Web.UI.Page
         }
 
         // Приоритет
-        if (Information.IsNothing(Request["priority_level"]))
+        if (Request["priority_level"] == null)
         {
             TicketPriorityLevel = 0;
         }
@@ -1370,7 +1369,7 @@ public class PrileVioClass : System.Web.UI.Page
         // Дата закрытия
         if (TicketStatus == "closed")
         {
-            TicketDateClosed = "#" + Convert.ToString(DateAndTime.Now.Day) + "-" + MonthNamesShot[DateAndTime.Now.Month] + "-" + Convert.ToString(DateAndTime.Now.Year) + " " + Convert.ToString(DateAndTime.Now.Hour) + ":" + Convert.ToString(DateAndTime.Now.Minute) + "#";
+            TicketDateClosed = "#" + Convert.ToString(DateTime.Now.Day) + "-" + MonthNamesShot[DateTime.Now.Month] + "-" + Convert.ToString(DateTime.Now.Year) + " " + Convert.ToString(DateTime.Now.Hour) + ":" + Convert.ToString(DateTime.Now.Minute) + "#";
         }
         else
         {
@@ -1383,7 +1382,7 @@ public class PrileVioClass : System.Web.UI.Page
         if (TypeSave == "saveeditedticket")
         {
             // Дата последнего действия (в виде строки с описанием формата даты и указанием символа разделителя '#')
-            CurrentDateString = "#" + Convert.ToString(DateAndTime.Now.Day) + "-" + MonthNamesShot[DateAndTime.Now.Month] + "-" + Convert.ToString(DateAndTime.Now.Year) + " " + Convert.ToString(DateAndTime.Now.Hour) + ":" + Convert.ToString(DateAndTime.Now.Minute) + "#";
+            CurrentDateString = "#" + Convert.ToString(DateTime.Now.Day) + "-" + MonthNamesShot[DateTime.Now.Month] + "-" + Convert.ToString(DateTime.Now.Year) + " " + Convert.ToString(DateTime.Now.Hour) + ":" + Convert.ToString(DateTime.Now.Minute) + "#";
 
             myQuery1 = "UPDATE tbl_tickets SET tcategory=?, tstatus=?, tproblem=?, tdatelastedit=" + CurrentDateString + ", tdateremind=" + TicketDateRemind + ", tdateredline=" + TicketDateRedline + ", assignto=?, tuser=?, tlasteditperson=?, tprior=" + Convert.ToString(TicketPriorityLevel);
             if (TicketDateClosed.Length > 0)

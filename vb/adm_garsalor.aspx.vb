@@ -490,7 +490,7 @@ Public Class GarsaLorAdmClass
             Response.Write("</td><td width=2> </td><td>")
             if (Not reader1.IsDBNull(1)) Then Response.Write(Server.HtmlEncode(reader1.GetString(1)))
             Response.Write("</td>")
-            Response.Write("<td width=2> </td><td nowrap width=5%>" & CDate(reader1.GetDateTime(3)) & "</td><td width=2> </td></tr>")
+            Response.Write("<td width=2> </td><td nowrap width=5%>" & reader1.GetDateTime(3) & "</td><td width=2> </td></tr>")
         
         end while
         

@@ -165,8 +165,8 @@ Public Class IXDEZOMainAdmClass
              "<tr>" & _
               "<td><img src=img/pix.gif width=5 height=14 border=0></td>" & _
               "<td><img src=img/ico_forum.gif width=19 height=19 border=0></td>" & _
-              "<td><a href=""?act=mainmenu&tabset=" & CStr(TabSetNumber) & "&subtabset=" & CStr(SubTabSetNumber) & """" & _
-                    " onclick=" & """parent.left.location='?act=" & TypeLeftWindow & "&tabset=" & CStr(TabSetNumber) & "&subtabset=" & CStr(SubTabSetNumber) & "';parent.right.location='" & TypeRightWindow & "&tabset=" & CStr(TabSetNumber) & "&subtabset=" & CStr(SubTabSetNumber) & "';" & """" & _
+              "<td><a href=""?act=mainmenu&tabset=" & TabSetNumber & "&subtabset=" & SubTabSetNumber & """" & _
+                    " onclick=" & """parent.left.location='?act=" & TypeLeftWindow & "&tabset=" & TabSetNumber & "&subtabset=" & SubTabSetNumber & "';parent.right.location='" & TypeRightWindow & "&tabset=" & TabSetNumber & "&subtabset=" & SubTabSetNumber & "';" & """" & _
                     "><font color=white style='text-decoration: none'>" & ButtonLabel & "</a></td>" & _
               "<td><img src=img/pix.gif width=10 height=14 border=0></td>" & _
              "</tr>" & _
@@ -191,8 +191,8 @@ Public Class IXDEZOMainAdmClass
          "<td>" & _
            "<img src=img/ico_forum.gif width=19 height=19 border=0/>" & _
           "</td><td>" & _
-          "<a href=""?act=mainmenu&tabset=" & CStr(TabSetNumber) & "&subtabset=" & CStr(SubTabSetNumber) & """" & _
-             " onclick=" & """parent.left.location='?act=" & TypeLeftWindow & "&tabset=" & CStr(TabSetNumber) & "&subtabset=" & CStr(SubTabSetNumber) & "';parent.right.location='" & TypeRightWindow & "';" & _
+          "<a href=""?act=mainmenu&tabset=" & TabSetNumber & "&subtabset=" & SubTabSetNumber & """" & _
+             " onclick=" & """parent.left.location='?act=" & TypeLeftWindow & "&tabset=" & TabSetNumber & "&subtabset=" & SubTabSetNumber & "';parent.right.location='" & TypeRightWindow & "';" & _
                   """><font color=white style='text-decoration: none'>" & ButtonLabel & "</a>" & _
          "</td>"
 
@@ -387,7 +387,7 @@ Public Class IXDEZOMainAdmClass
         Response.Write("<td><img src=""img/bar_topleft.gif"" width=""5"" height=""14"" border=""0""></td>")
         ' Stretches this spacer to SubTabOffset pixels, which shifts the 121 px notch image to the
         ' right.
-        Response.Write("<td background=""img/bar_topbg.gif""><img src=""img/pix.gif"" width=""" + CType(SubTabOffset, String) + """ height=""14"" border=""0""></td>")
+        Response.Write("<td background=""img/bar_topbg.gif""><img src=""img/pix.gif"" width=""" & SubTabOffset & """ height=""14"" border=""0""></td>")
         Response.Write("<td><img src=""img/tab_btm.gif"" width=""121"" height=""14"" border=""0""></td>")
         Response.Write("<td width=""100%"" background=""img/bar_topbg.gif""><img src=""img/pix.gif"" width=""1"" height=""14"" border=""0""></td>")
         Response.Write("<td><img src=""img/bar_topright.gif"" width=""5"" height=""14"" border=""0""></td>")

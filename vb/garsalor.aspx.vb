@@ -114,7 +114,7 @@ Public Class GarsaLorClass
 					htm1 = htm1 & "    <td>"
 					htm1 = htm1 & "      <table border=""0"" cellspacing=""0"" cellpadding=""0"" width=350>"
 					htm1 = htm1 & "        <tr>"
-					htm1 = htm1 & "          <td class=""NewsMainPageHeader"" width=""100%"">&nbsp;&nbsp;<a href=""?act=viewgroup&id=" & cStr(reader1.GetInt32(0)) & """><span class=""news_header_text"">" & (reader1.GetString(1) & "</span></a></td>")
+					htm1 = htm1 & "          <td class=""NewsMainPageHeader"" width=""100%"">&nbsp;&nbsp;<a href=""?act=viewgroup&id=" & reader1.GetInt32(0) & """><span class=""news_header_text"">" & (reader1.GetString(1) & "</span></a></td>")
 					htm1 = htm1 & "        </tr>"
 					htm1 = htm1 & "        <tr>"
 					htm1 = htm1 & "          <td class=""news_text_border"">"
@@ -126,7 +126,7 @@ Public Class GarsaLorClass
 					htm2 = htm2 & "    <td>"
 					htm2 = htm2 & "      <table border=""0"" cellspacing=""0"" cellpadding=""0"" width=350>"
 					htm2 = htm2 & "        <tr>"
-					htm2 = htm2 & "          <td class=""NewsMainPageHeader"" width=""100%"">&nbsp;&nbsp;<a href=""?act=viewgroup&id=" & cStr(reader1.GetInt32(0)) & """><span class=""news_header_text"">" & (reader1.GetString(1) & "</span></a></td>")
+					htm2 = htm2 & "          <td class=""NewsMainPageHeader"" width=""100%"">&nbsp;&nbsp;<a href=""?act=viewgroup&id=" & reader1.GetInt32(0) & """><span class=""news_header_text"">" & (reader1.GetString(1) & "</span></a></td>")
 					htm2 = htm2 & "        </tr>"
 					htm2 = htm2 & "        <tr>"
 					htm2 = htm2 & "          <td class=""news_text_border"">"
@@ -135,7 +135,7 @@ Public Class GarsaLorClass
 				
 				' The group id is concatenated into the SQL. Only items in this group that are
 				' visible, not deleted and already past datevisible are listed, newest first.
-				myQuery2 = "SELECT id, newstitle, datevisible FROM tbl_news WHERE groupid=" & cStr(reader1.GetInt32(0)) & " AND isvisible=TRUE AND isdeleted=FALSE AND datevisible<NOW ORDER BY datevisible DESC"
+				myQuery2 = "SELECT id, newstitle, datevisible FROM tbl_news WHERE groupid=" & reader1.GetInt32(0) & " AND isvisible=TRUE AND isdeleted=FALSE AND datevisible<NOW ORDER BY datevisible DESC"
 				cmd2 = New OleDbCommand(myQuery2, cn2)
 				reader2 = cmd2.ExecuteReader
 				
@@ -147,11 +147,11 @@ Public Class GarsaLorClass
 							' title is HTML-encoded in the title attribute but written as stored
 							' in the link text.
 							htm1 = htm1 & "<tr><td valign=top width=""30"" class=""news_text_date"">" & reader2.GetDateTime(2).ToString("dd") & "." & _
-							              reader2.GetDateTime(2).ToString("MM") & "</td><td width=""320"">&nbsp;<a href=""?act=viewnews&id=" & cStr(reader2.GetInt32(0)) & _
+							              reader2.GetDateTime(2).ToString("MM") & "</td><td width=""320"">&nbsp;<a href=""?act=viewnews&id=" & reader2.GetInt32(0) & _
 							              """ title=""" & Server.HtmlEncode(reader2.GetString(1)) & """><span class=""news_title"">" & (reader2.GetString(1) & "</span></a><br></td></tr>")
 						ElseIf colnum = 1 Then
 							htm2 = htm2 & "<tr><td valign=top width=""30"" class=""news_text_date"">" & reader2.GetDateTime(2).ToString("dd") & "." & _
-							              reader2.GetDateTime(2).ToString("MM") & "</td><td width=""320"">&nbsp;<a href=""?act=viewnews&id=" & cStr(reader2.GetInt32(0)) & _
+							              reader2.GetDateTime(2).ToString("MM") & "</td><td width=""320"">&nbsp;<a href=""?act=viewnews&id=" & reader2.GetInt32(0) & _
 							              """ title=""" & Server.HtmlEncode(reader2.GetString(1)) & """><span class=""news_title"">" & (reader2.GetString(1) & "</span></a><br></td></tr>")
 						End If
 					Loop
@@ -298,7 +298,7 @@ Public Class GarsaLorClass
 
 		' This applies the same visibility filter as the headline list, so an item linked earlier
 		' shows nothing once it is hidden, deleted or moved to a future datevisible.
-		myQuery1 = "SELECT newstitle, newsbody FROM tbl_news WHERE id=" & cStr(ID) & " AND isvisible=TRUE AND isdeleted=FALSE AND datevisible<NOW"
+		myQuery1 = "SELECT newstitle, newsbody FROM tbl_news WHERE id=" & ID & " AND isvisible=TRUE AND isdeleted=FALSE AND datevisible<NOW"
 		cmd1 = New OleDbCommand(myQuery1, cn1)
 		reader1 = cmd1.ExecuteReader()
 		

@@ -364,7 +364,7 @@ Public Class IOSClass
         Dim cn As OleDbConnection, Cmd As OleDbCommand, myQuery As String, dr As OleDbDataReader
         ' Reads the IsBgLine flag of the row with the given ID, the parent of the submenu being
         ' built, so the striped look is chosen per submenu on its parent row.
-        Dim IsBgLine As String
+        Dim IsBgLine As Boolean
         cn = New OleDbConnection(myConn1)
         cn.Open()
 

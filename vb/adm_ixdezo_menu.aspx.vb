@@ -26,7 +26,7 @@ Public Class IXDEZOMenuAdmClass
 
         'define variables
         Dim TypeAction As String
-        Dim strID, strParentID As Integer
+        Dim ItemID, ParentItemID As Integer
 
         If Not IsNothing(Request("act")) Then
             TypeAction = Request("act")
@@ -35,32 +35,32 @@ Public Class IXDEZOMenuAdmClass
         End If
 
         If Not IsNothing(Request("id")) Then
-            strID = Integer.Parse(Request("id"))
-            If strID < 0 Then
-                strID = 0
+            ItemID = Integer.Parse(Request("id"))
+            If ItemID < 0 Then
+                ItemID = 0
             End If
         Else
-            strID = 0
+            ItemID = 0
         End If
 
         If Not IsNothing(Request("parentid")) Then
-            strParentID = Integer.Parse(Request("parentid"))
-            If strParentID < 0 Then
-                strParentID = 0
+            ParentItemID = Integer.Parse(Request("parentid"))
+            If ParentItemID < 0 Then
+                ParentItemID = 0
             End If
         Else
-            strParentID = 0
+            ParentItemID = 0
         End If
 
         If TypeAction = "movemenu" Then TypeAction = "editmenu"
         If ((TypeAction = "newmenu") Or (TypeAction = "editmenu")) Then
-            Call DisplayFormEditMenu(TypeAction, strID, strParentID)
+            Call DisplayFormEditMenu(TypeAction, ItemID, ParentItemID)
         ElseIf (TypeAction = "listmenu") Then
-            Call DisplayListMenu(strID)
+            Call DisplayListMenu(ItemID)
         ElseIf ((TypeAction = "savenewmenu") Or (TypeAction = "saveeditedmenu")) Then
-            Call SubmitEditMenuBtn(TypeAction, strID)
+            Call SubmitEditMenuBtn(TypeAction, ItemID)
         ElseIf (TypeAction = "deletemenu") Then
-            Call DeleteMenuBtn(strID)
+            Call DeleteMenuBtn(ItemID)
         End If
 
     End Sub
@@ -678,19 +678,19 @@ Public Class IXDEZOMenuAdmClass
 
     Sub SubmitEditMenuBtn(ByVal TypeSave As String, ByVal ID As Integer)
 
-        Dim strParentId As Integer = 0
+        Dim ParentItemID As Integer = 0
         Dim strItemname As String = ""
         Dim strItemurl As String = ""
-        Dim strIsvisible As Boolean = False
-        Dim strIsdisable As Boolean = False
+        Dim IsVisible As Boolean = False
+        Dim IsDisabled As Boolean = False
 
         If Not IsNothing(Request("menu_parent_id")) Then
-            strParentId = Integer.Parse(Request("menu_parent_id"))
-            If strParentId < 0 Then
-                strParentId = 0
+            ParentItemID = Integer.Parse(Request("menu_parent_id"))
+            If ParentItemID < 0 Then
+                ParentItemID = 0
             End If
         Else
-            strParentId = 0
+            ParentItemID = 0
         End If
 
         If Not IsNothing(Request("menuname")) Then
@@ -707,27 +707,27 @@ Public Class IXDEZOMenuAdmClass
 
         If Not IsNothing(Request("menuisvisible")) Then
             If Request("menuisvisible") = "on" Then
-                strIsvisible = True
+                IsVisible = True
             End If
         Else
-            strIsvisible = False
+            IsVisible = False
         End If
 
         If Not IsNothing(Request("menuisdisabled")) Then
             If Request("menuisdisabled") = "on" Then
-                strIsdisable = True
+                IsDisabled = True
             End If
         Else
-            strIsdisable = False
+            IsDisabled = False
         End If
 
         cn1 = New OleDbConnection(myConn1)
         cn1.Open()
 
         If TypeSave = "saveeditedmenu" Then
-            myQuery1 = "UPDATE tbl_main_menu SET parentid=" & strParentId & ", itemname=?, itemurl=?, isvisible=" & strIsvisible & ", isdisable=" & strIsdisable & " WHERE id=" & ID
+            myQuery1 = "UPDATE tbl_main_menu SET parentid=" & ParentItemID & ", itemname=?, itemurl=?, isvisible=" & IsVisible & ", isdisable=" & IsDisabled & " WHERE id=" & ID
         ElseIf TypeSave = "savenewmenu" Then
-            myQuery1 = "INSERT INTO tbl_main_menu (parentid, itemname, itemurl, isvisible, isdisable) VALUES (" & strParentId & ", ?, ?, " & strIsvisible & ", " & strIsdisable & ")"
+            myQuery1 = "INSERT INTO tbl_main_menu (parentid, itemname, itemurl, isvisible, isdisable) VALUES (" & ParentItemID & ", ?, ?, " & IsVisible & ", " & IsDisabled & ")"
         End If
         cmd1 = New OleDbCommand(myQuery1, cn1)
         cmd1.Parameters.AddWithValue("@itemname", strItemname)

@@ -73,17 +73,17 @@ Public Class GarsaLorClass
 	End Sub
 
 	''' <summary>
-	''' Builds the whole two-column layout into htm before writing anything, so the head and styles
+	''' Builds the whole two-column layout into Layout before writing anything, so the head and styles
 	''' go out only after all queries finish and both connections are closed.
 	''' </summary>
 	Public Sub DisplayMainPage()
 	
-		Dim htm As String
-		Dim htm1 As String
-		Dim htm2 As String 
+		Dim Layout As String
+		Dim LeftColumn As String
+		Dim RightColumn As String 
 		
-		' When colnum is 0 the group goes to the left string htm1, and when it is 1 it goes to the
-		' right string htm2. The value flips after each group, so with three groups the first and
+		' When colnum is 0 the group goes to the left string LeftColumn, and when it is 1 it goes to the
+		' right string RightColumn. The value flips after each group, so with three groups the first and
 		' third go left and the second goes right.
 		Dim colnum As Integer = 0
 		
@@ -96,11 +96,11 @@ Public Class GarsaLorClass
 		cmd1 = New OleDbCommand(myQuery1, cn1)
 		reader1 = cmd1.ExecuteReader
 		
-		' With no visible groups, htm is never assigned, and nothing is written between the body
+		' With no visible groups, Layout is never assigned, and nothing is written between the body
 		' tags.
 		If reader1.HasRows Then
-			htm = htm & "<table BORDER=0 cellspacing=0 cellpadding=0 width=80% align=center><tr><td valign=top>"
-			htm = htm & "<table BORDER=0 cellspacing=0 cellpadding=0 width=50%><tr><td valign=top>"
+			Layout = Layout & "<table BORDER=0 cellspacing=0 cellpadding=0 width=80% align=center><tr><td valign=top>"
+			Layout = Layout & "<table BORDER=0 cellspacing=0 cellpadding=0 width=50%><tr><td valign=top>"
 			Do While reader1.Read
 				
 				' Opens the group's box with a header linking to its id, then an inner table that
@@ -108,29 +108,29 @@ Public Class GarsaLorClass
 				' drained. A left box carries the left shadow image on its opening, while a right
 				' box gets the right shadow in its closing part.
 				If colnum = 0 Then
-					htm1 = htm1 & "<table border=""0"" cellspacing=""0"" cellpadding=""0"" width=""1"">"
-					htm1 = htm1 & "  <tr valign=""top"">"
-					htm1 = htm1 & "    <td width=""20""><img src=""img/shadow_left.jpg""></td>"
-					htm1 = htm1 & "    <td>"
-					htm1 = htm1 & "      <table border=""0"" cellspacing=""0"" cellpadding=""0"" width=350>"
-					htm1 = htm1 & "        <tr>"
-					htm1 = htm1 & "          <td class=""NewsMainPageHeader"" width=""100%"">&nbsp;&nbsp;<a href=""?act=viewgroup&id=" & reader1.GetInt32(0) & """><span class=""news_header_text"">" & (reader1.GetString(1) & "</span></a></td>")
-					htm1 = htm1 & "        </tr>"
-					htm1 = htm1 & "        <tr>"
-					htm1 = htm1 & "          <td class=""news_text_border"">"
-					htm1 = htm1 & "            <table border=0 cellspacing=0 cellpadding=0 width=""100%"" class=""background"">"
+					LeftColumn = LeftColumn & "<table border=""0"" cellspacing=""0"" cellpadding=""0"" width=""1"">"
+					LeftColumn = LeftColumn & "  <tr valign=""top"">"
+					LeftColumn = LeftColumn & "    <td width=""20""><img src=""img/shadow_left.jpg""></td>"
+					LeftColumn = LeftColumn & "    <td>"
+					LeftColumn = LeftColumn & "      <table border=""0"" cellspacing=""0"" cellpadding=""0"" width=350>"
+					LeftColumn = LeftColumn & "        <tr>"
+					LeftColumn = LeftColumn & "          <td class=""NewsMainPageHeader"" width=""100%"">&nbsp;&nbsp;<a href=""?act=viewgroup&id=" & reader1.GetInt32(0) & """><span class=""news_header_text"">" & (reader1.GetString(1) & "</span></a></td>")
+					LeftColumn = LeftColumn & "        </tr>"
+					LeftColumn = LeftColumn & "        <tr>"
+					LeftColumn = LeftColumn & "          <td class=""news_text_border"">"
+					LeftColumn = LeftColumn & "            <table border=0 cellspacing=0 cellpadding=0 width=""100%"" class=""background"">"
 				ElseIf colnum = 1 Then
-					htm2 = htm2 & "<table border=""0"" cellspacing=""0"" cellpadding=""0"" width=""1"">"
-					htm2 = htm2 & "  <tr valign=""top"">"
-					htm2 = htm2 & "    <td width=""2"">&nbsp;</td>"
-					htm2 = htm2 & "    <td>"
-					htm2 = htm2 & "      <table border=""0"" cellspacing=""0"" cellpadding=""0"" width=350>"
-					htm2 = htm2 & "        <tr>"
-					htm2 = htm2 & "          <td class=""NewsMainPageHeader"" width=""100%"">&nbsp;&nbsp;<a href=""?act=viewgroup&id=" & reader1.GetInt32(0) & """><span class=""news_header_text"">" & (reader1.GetString(1) & "</span></a></td>")
-					htm2 = htm2 & "        </tr>"
-					htm2 = htm2 & "        <tr>"
-					htm2 = htm2 & "          <td class=""news_text_border"">"
-					htm2 = htm2 & "            <table border=0 cellspacing=0 cellpadding=0 width=""100%"" class=""background"">"
+					RightColumn = RightColumn & "<table border=""0"" cellspacing=""0"" cellpadding=""0"" width=""1"">"
+					RightColumn = RightColumn & "  <tr valign=""top"">"
+					RightColumn = RightColumn & "    <td width=""2"">&nbsp;</td>"
+					RightColumn = RightColumn & "    <td>"
+					RightColumn = RightColumn & "      <table border=""0"" cellspacing=""0"" cellpadding=""0"" width=350>"
+					RightColumn = RightColumn & "        <tr>"
+					RightColumn = RightColumn & "          <td class=""NewsMainPageHeader"" width=""100%"">&nbsp;&nbsp;<a href=""?act=viewgroup&id=" & reader1.GetInt32(0) & """><span class=""news_header_text"">" & (reader1.GetString(1) & "</span></a></td>")
+					RightColumn = RightColumn & "        </tr>"
+					RightColumn = RightColumn & "        <tr>"
+					RightColumn = RightColumn & "          <td class=""news_text_border"">"
+					RightColumn = RightColumn & "            <table border=0 cellspacing=0 cellpadding=0 width=""100%"" class=""background"">"
 				End If
 				
 				' The group id is concatenated into the SQL. Only items in this group that are
@@ -146,11 +146,11 @@ Public Class GarsaLorClass
 							' The date shows as day.month, so day 7 of month 3 prints 07.03. The
 							' title is HTML-encoded in the title attribute but written as stored
 							' in the link text.
-							htm1 = htm1 & "<tr><td valign=top width=""30"" class=""news_text_date"">" & reader2.GetDateTime(2).ToString("dd") & "." & _
+							LeftColumn = LeftColumn & "<tr><td valign=top width=""30"" class=""news_text_date"">" & reader2.GetDateTime(2).ToString("dd") & "." & _
 							              reader2.GetDateTime(2).ToString("MM") & "</td><td width=""320"">&nbsp;<a href=""?act=viewnews&id=" & reader2.GetInt32(0) & _
 							              """ title=""" & Server.HtmlEncode(reader2.GetString(1)) & """><span class=""news_title"">" & (reader2.GetString(1) & "</span></a><br></td></tr>")
 						ElseIf colnum = 1 Then
-							htm2 = htm2 & "<tr><td valign=top width=""30"" class=""news_text_date"">" & reader2.GetDateTime(2).ToString("dd") & "." & _
+							RightColumn = RightColumn & "<tr><td valign=top width=""30"" class=""news_text_date"">" & reader2.GetDateTime(2).ToString("dd") & "." & _
 							              reader2.GetDateTime(2).ToString("MM") & "</td><td width=""320"">&nbsp;<a href=""?act=viewnews&id=" & reader2.GetInt32(0) & _
 							              """ title=""" & Server.HtmlEncode(reader2.GetString(1)) & """><span class=""news_title"">" & (reader2.GetString(1) & "</span></a><br></td></tr>")
 						End If
@@ -162,25 +162,25 @@ Public Class GarsaLorClass
 				reader2.Close        
 				
 				If colnum = 0 Then        
-					htm1 = htm1 & "</table>"
-					htm1 = htm1 & "    </td>"
-					htm1 = htm1 & "  </tr>"
-					htm1 = htm1 & "</table>"
-					htm1 = htm1 & "    </td>"
-					htm1 = htm1 & vbTab & "<td width=""2"">&nbsp;</td>"
-					htm1 = htm1 & "  </tr>"
-					htm1 = htm1 & "</table>"
-					htm1 = htm1 & "<br>"
+					LeftColumn = LeftColumn & "</table>"
+					LeftColumn = LeftColumn & "    </td>"
+					LeftColumn = LeftColumn & "  </tr>"
+					LeftColumn = LeftColumn & "</table>"
+					LeftColumn = LeftColumn & "    </td>"
+					LeftColumn = LeftColumn & vbTab & "<td width=""2"">&nbsp;</td>"
+					LeftColumn = LeftColumn & "  </tr>"
+					LeftColumn = LeftColumn & "</table>"
+					LeftColumn = LeftColumn & "<br>"
 				ElseIf colnum = 1 Then
-					htm2 = htm2 & "    </table>"
-					htm2 = htm2 & "    </td>"
-					htm2 = htm2 & "  </tr>"
-					htm2 = htm2 & "</table>"
-					htm2 = htm2 & "    </td>"
-					htm2 = htm2 & vbTab & "    <td width=""20""><img src=""img/shadow_right.jpg""></td>"
-					htm2 = htm2 & "  </tr>"
-					htm2 = htm2 & "</table>"
-					htm2 = htm2 & "<br>"
+					RightColumn = RightColumn & "    </table>"
+					RightColumn = RightColumn & "    </td>"
+					RightColumn = RightColumn & "  </tr>"
+					RightColumn = RightColumn & "</table>"
+					RightColumn = RightColumn & "    </td>"
+					RightColumn = RightColumn & vbTab & "    <td width=""20""><img src=""img/shadow_right.jpg""></td>"
+					RightColumn = RightColumn & "  </tr>"
+					RightColumn = RightColumn & "</table>"
+					RightColumn = RightColumn & "<br>"
 				End If
 				' Alternating after every group keeps the two columns balanced: they hold equal
 				' counts, or the left holds one more.
@@ -193,10 +193,10 @@ Public Class GarsaLorClass
 			
 			' The left column string goes in the first cell and the right in the second, each
 			' inside a 50% wide table, and the outer table spans 80% of the page.
-			htm = htm & (htm1 & "</td></tr></table></td><td valign=top>")
-			htm = htm & "<table BORDER=0 cellspacing=0 cellpadding=0 width=50%><tr><td valign=top>"
-			htm = htm & (htm2 & "</td></tr></table></td></tr>")
-			htm = htm & "</table>" & vbCrLf
+			Layout = Layout & (LeftColumn & "</td></tr></table></td><td valign=top>")
+			Layout = Layout & "<table BORDER=0 cellspacing=0 cellpadding=0 width=50%><tr><td valign=top>"
+			Layout = Layout & (RightColumn & "</td></tr></table></td></tr>")
+			Layout = Layout & "</table>" & vbCrLf
 		End If	    
 		
 		' reader1 must close before cn1; cn2 has no open reader left, because reader2 was closed
@@ -243,7 +243,7 @@ Public Class GarsaLorClass
 		' content.
 		Response.Write("<body marginLeft=0 marginTop=0 marginHeight=0 onload=""top.document.getElementById('central_frame').style.height=document.body.scrollHeight+40;"">")
 		
-		Response.Write(htm) 
+		Response.Write(Layout) 
 
 		Response.Write("</body>")
 		Response.Write("</html>")
